@@ -1,0 +1,343 @@
+Imports Autodesk.AutoCAD.Interop
+Imports Autodesk.AutoCAD.Interop.Common
+Imports Autodesk.AutoCAD.Geometry
+
+Partial Public Class UCszelv
+    Inherits System.Windows.Forms.UserControl
+
+    Private Sub Button9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button9.Click
+        Dim acDoc As AcadDocument = AcadThisDrawing()
+        Dim objSelSetC As AcadSelectionSet
+
+        Dim ANYPoint As AcadLine, ANYPoint2 As AcadLine, ACADPLine As AcadLWPolyline, ACADBLOCK As AcadBlockReference
+
+        Dim ac002 As Integer, p1(0 To 2) As Double, p1z(0 To 2) As Double, sA1, tpoint As Double, basePoint(0 To 2) As Double
+        Dim klpont(0 To 2) As Double, forgpont(0 To 2) As Double
+        Dim c5, c6, stvpont, endvpont, A3Dpoints As Object, valid_point As Double, forgszog As Double, valaszfeli As String
+        Dim dblLineWidth As Double
+        Dim strLayer As String
+        Dim i As Integer
+
+        Dim ColorIndex As Integer
+        Dim localPlace As Integer, localScale As Integer, Placeintext As String
+        Dim xform As Double
+        Dim lastes, lastent, lasenty
+        Dim rVal0 As String, rVal1 As String
+        Dim bn1, bn2, bn3
+        Dim pspace As Integer, angle As Double, rVal2
+        Dim atributes As Object, attri1 As AcadAttributeReference
+        Dim pont1, pont2, i1
+        Dim polyline0 As Double, pont0(0 To 4)
+        Dim p2fok(0 To 2) As Double
+        Dim kp2(0 To 2) As Double
+        Dim kt1(0 To 2) As Double
+        Dim kt2(0 To 2) As Double
+        Dim distance0, distancetol0, distancetol20
+        Dim alppfok(0 To 2) As Double
+        Dim klpont2(0 To 2) As Double
+        Dim vonalszog As Double
+        Dim keditpont(2, 0) As Double
+        Dim Pontok As AcadObject
+        Dim Point0 As AcadPoint
+        Dim Block0 As AcadBlockReference
+        Dim Line0 As AcadLine
+        Dim Polyline0a As AcadLWPolyline
+        Dim polyline3d As Acad3DPolyline
+        Dim CircleA As AcadCircle, ArcA As AcadArc
+        Dim koord3d As Object, maxj2 As Integer, maxj0 As Integer
+
+        Dim Point2 As Point3d, vector2 As Vector3d, enttype0 As String, globarbmaske As String
+        Dim nextstationT As Double, nextstation As Double
+        Dim VectorPSPincelevel(0 To 2) As Double
+        Double.TryParse(TextBox4.Text, nextstation)
+        Double.TryParse(TextBox1.Text, nextstationT)
+        Dim AttributeString As String, valid As String
+        Dim atrib3 As String, eleres As String
+
+        Dim acblRefColl As Object
+        Dim ii As Integer
+
+        If iscadbusy() = True Then
+            MsgBox("Please cancel the previous command [ESC] !!!")
+        Else
+            ' Label11 shows "Not selected" until a polyline has been picked. Label12 then holds
+            ' its handle.
+            If Label11.Text <> "Not selected" Then
+                'Polyline megnyitása
+                Try
+                    ' An erased object or an invalid handle throws here. That is how a stale
+                    ' selection is caught.
+                    ACADPLine = acDoc.HandleToObject(Label12.Text)
+                Catch ex As Exception
+                    MsgBox("Please select one polyline !!!")
+                    Exit Sub
+                End Try
+
+                Try
+                    eleres = "NEM"
+
+                    ' An empty, unreadable or zero step in TextBox4 becomes 0.1 and sets eleres to
+                    ' "IGEN". That later deletes every offset line, so only the labels remain.
+                    If nextstation = 0 Then
+                        nextstation = 0.1
+                        eleres = "IGEN"
+                    End If
+                    objSelSetC = ssselectSCRALL("K0011X", "Select objects (point, block, circle, arc, line, polyline, 3D polyline) along the polyline: [ESC] :")
+                    ' feliratrakas pontkerészítés
+
+                    For Each Pontok In objSelSetC
+                        ' Entity types not handled below keep "NEM" and are skipped.
+                        enttype0 = "NEM"
+                        globarbmaske = ""
+                        If Pontok.ObjectName.ToString = "AcDbPoint" Then
+                            Point0 = Pontok
+                            ' Each entity resets keditpont, so vertices from the previous object
+                            ' never carry over.
+                            ReDim keditpont(2, 0)
+                            klpont2 = Point0.Coordinates
+                            keditpont(0, 0) = klpont2(0)
+                            keditpont(1, 0) = klpont2(1)
+                            enttype0 = "IGEN"
+                            globarbmaske = "POINT"
+                        End If
+                        If Pontok.ObjectName.ToString = "AcDbLine" Then
+                            Line0 = Pontok
+                            ReDim keditpont(2, 1)
+                            klpont2 = Line0.StartPoint
+                            keditpont(0, 0) = klpont2(0)
+                            keditpont(1, 0) = klpont2(1)
+                            klpont2 = Line0.EndPoint
+                            keditpont(0, 1) = klpont2(0)
+                            keditpont(1, 1) = klpont2(1)
+                            enttype0 = "IGEN"
+                            globarbmaske = "LINE"
+                        End If
+                        If Pontok.ObjectName.ToString = "AcDbPolyline" Then
+                            Polyline0a = Pontok
+                            A3Dpoints = Polyline0a.Coordinates
+                            ReDim keditpont(2, 0)
+                            maxj0 = 0
+
+                            ' Lightweight polyline coordinates are flat X,Y pairs, so the loop
+                            ' steps by 2.
+                            For ac002 = 0 To A3Dpoints.length - 1 Step 2
+                                ' ReDim Preserve can only grow the last dimension. That is why
+                                ' vertices are stored as columns and the X/Y/Z rows come first.
+                                ReDim Preserve keditpont(2, maxj0)
+                                keditpont(0, maxj0) = A3Dpoints(ac002)
+                                keditpont(1, maxj0) = A3Dpoints(ac002 + 1)
+                                maxj0 = maxj0 + 1
+                            Next
+                            globarbmaske = "POLYLINE"
+                            enttype0 = "IGEN"
+                            ' The stationing polyline itself may be in the selection. Its own
+                            ' vertices are not labelled.
+                            If Polyline0a.Handle = ACADPLine.Handle Then
+                                enttype0 = "NEM"
+                            End If
+                        End If
+                        If Pontok.ObjectName.ToString = "AcDb3dPolyline" Then
+                            polyline3d = Pontok
+                            A3Dpoints = polyline3d.Coordinates
+                            ReDim keditpont(2, 0)
+                            maxj0 = 0
+
+                            ' 3D polyline coordinates are flat X,Y,Z triples. The loop steps by 3
+                            ' and keeps only X and Y, so heights are ignored.
+                            For ac002 = 0 To A3Dpoints.length - 2 Step 3
+                                ReDim Preserve keditpont(2, maxj0)
+                                keditpont(0, maxj0) = A3Dpoints(ac002)
+                                keditpont(1, maxj0) = A3Dpoints(ac002 + 1)
+                                maxj0 = maxj0 + 1
+                            Next
+                            enttype0 = "IGEN"
+                            globarbmaske = "3D POLYLINE"
+                        End If
+                        If Pontok.ObjectName.ToString = "AcDbBlockReference" Then
+                            Block0 = Pontok
+                            ReDim keditpont(2, 0)
+                            klpont2 = Block0.InsertionPoint
+                            keditpont(0, 0) = klpont2(0)
+                            keditpont(1, 0) = klpont2(1)
+                            enttype0 = "IGEN"
+                            atrib3 = ""
+                            If Block0.HasAttributes Then
+                                atributes = Block0.GetAttributes
+                                For ac002 = 0 To atributes.length - 1
+                                    attri1 = atributes(ac002)
+                                    atrib3 = atrib3 & ";" & attri1.TextString
+                                Next
+                                ' The label text is "BLOCK;" plus the block name, followed by each
+                                ' attribute value after a ';'. For example: "BLOCK;Name;A;B".
+                                globarbmaske = "BLOCK;" & Block0.EffectiveName & atrib3
+                            Else
+                                globarbmaske = "BLOCK;" & Block0.EffectiveName
+                            End If
+                        End If
+                        If Pontok.ObjectName.ToString = "AcDbCircle" Then
+                            CircleA = Pontok
+                            ReDim keditpont(2, 0)
+                            klpont2 = CircleA.Center
+                            keditpont(0, 0) = klpont2(0)
+                            keditpont(1, 0) = klpont2(1)
+                            enttype0 = "IGEN"
+                            globarbmaske = "CIRCLE"
+                        End If
+                        If Pontok.ObjectName.ToString = "AcDbArc" Then
+                            ArcA = Pontok
+                            ReDim keditpont(2, 1)
+                            klpont2 = ArcA.StartPoint
+                            keditpont(0, 0) = klpont2(0)
+                            keditpont(1, 0) = klpont2(1)
+                            klpont2 = ArcA.EndPoint
+                            keditpont(0, 1) = klpont2(0)
+                            keditpont(1, 1) = klpont2(1)
+                            enttype0 = "IGEN"
+                            globarbmaske = "ARC"
+                        End If
+
+
+                        If enttype0 = "IGEN" Then
+                            ' The vertex count is the total element count divided by the row
+                            ' count. For example, keditpont(2, 3) holds 12 elements, 12 / 3 gives
+                            ' 4, so the loop runs for columns 0 to 3.
+                            For ac002 = 0 To (keditpont.Length / (UBound(keditpont, 1) + 1)) - 1
+                                p1(0) = keditpont(0, ac002)
+                                p1(1) = keditpont(1, ac002)
+
+                                ' The object point is projected with Z = 0. All stationing is done
+                                ' in the XY plane.
+                                pont0 = polypont2(ACADPLine.Handle, New Point3d(p1(0), p1(1), 0)) 'Ez nagyon fontos function, polypont2-be különösen ügyelni kell a pont értékére!!!
+
+                                polyline0 = pont0(2)
+                                ' Only projections strictly inside the polyline are labelled. A
+                                ' foot exactly at the start (0) or at the full length is skipped.
+                                If polyline0 < ACADPLine.Length And polyline0 > 0 Then
+                                    Point2 = pont0(0)
+                                    klpont(0) = Point2.X ' X CONVERT
+                                    klpont(1) = Point2.Y ' Y CONVERT
+
+                                    vector2 = pont0(1)
+                                    kt1(0) = vector2.X + Point2.X
+                                    kt1(1) = vector2.Y + Point2.Y
+
+                                    valid_point = tavketpont(p1, klpont)
+                                    'RAKJUK ÁT XY_BAN
+
+                                    kt2 = pontvisszafromszogtavolsag(klpont(0), klpont(1), valid_point, vonalszogfromtwopoints(klpont, kt1))
+                                    ANYPoint = acDoc.ModelSpace.AddLine(klpont, kt2)
+                                    ANYPoint2 = acDoc.ModelSpace.AddLine(klpont, kt2)
+                                    ' Only this line is tagged with the polyline handle. The erase
+                                    ' and report buttons find station lines through this tag, so
+                                    ' an untagged line is invisible to them.
+                                    ObjSetXData(ANYPoint, "TelmetorStation", ACADPLine.Handle)
+                                    forgszog = ANYPoint.Angle
+
+                                    ANYPoint.EndPoint = p1
+
+                                    ANYPoint2.Rotate(klpont, (Math.PI / 2))
+                                    ' Rotating the tangent copy by +90° about the foot gives the
+                                    ' left-hand normal. If the offset line's rounded angle is
+                                    ' within 90° of it, the object counts as LEFT, otherwise
+                                    ' RIGHT.
+                                    If Math.Abs(Math.Round(ANYPoint.Angle) - Math.Round(ANYPoint2.Angle)) < (Math.PI / 2) Then
+                                        forgszog = ANYPoint.Angle - (Math.PI / 2)
+                                        ' The station is the distance along the polyline, minus
+                                        ' globkhossz, plus the start station from TextBox1. For
+                                        ' example, 125.4 - 100 + 500 gives 525.4.
+                                        feliratlerakasaPONTRA(ANYPoint, forgszog, (polyline0 - globkhossz + nextstationT), polyline0, "LEFT", ACADPLine.Handle, globarbmaske)
+                                    Else
+                                        forgszog = ANYPoint.Angle + (Math.PI / 2)
+                                        feliratlerakasaPONTRA(ANYPoint, forgszog, (polyline0 - globkhossz + nextstationT), polyline0, "RIGHT", ACADPLine.Handle, globarbmaske)
+                                    End If
+                                    ' The rotated copy was only needed for the side test and is
+                                    ' never tagged.
+                                    ANYPoint2.Delete()
+                                    ' Index 2 of ComboBox3 also keeps the labels but removes the
+                                    ' offset lines.
+                                    If eleres = "IGEN" Or ComboBox3.SelectedIndex = 2 Then
+                                        ANYPoint.Delete()
+                                    End If
+                                End If
+                            Next
+                        End If
+                    Next
+                    ' feliratrakás vége
+
+                Catch ex As System.Exception
+                    ' Any error ends the loop without a message. Station marks already drawn stay
+                    ' in the drawing, and the busy flag is set back to "0".
+                    globaCADbusy = "0"
+                End Try
+            Else
+                MsgBox("Please select one polyline !!!")
+            End If
+        End If
+    End Sub
+
+    Private Sub Button10_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button10.Click
+        Dim acDoc As AcadDocument = AcadThisDrawing()
+
+        If iscadbusy() = True Then
+            MsgBox("Please cancel the previous command [ESC] !!!")
+        Else
+            Try
+                Dim ACADPLine As AcadLWPolyline
+                ' The lookup only confirms that the polyline still exists before tagged items are
+                ' erased or listed.
+                ACADPLine = acDoc.HandleToObject(Label12.Text)
+            Catch ex As Exception
+                MsgBox("Please select one polyline !!!")
+                Exit Sub
+            End Try
+            ' This removes every station line and label tagged with this polyline's handle.
+            xdatareaddel("TelmetorStation", Label12.Text)
+            MsgBox("Station lines & labels erased !!!")
+        End If
+    End Sub
+    Private Sub Button11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button11.Click
+        Dim acDoc As AcadDocument = AcadThisDrawing()
+
+        If iscadbusy() = True Then
+            MsgBox("Please cancel the previous command [ESC] !!!")
+        Else
+            Try
+                Dim ACADPLine As AcadLWPolyline
+                ACADPLine = acDoc.HandleToObject(Label12.Text)
+            Catch ex As Exception
+                MsgBox("Please select one polyline !!!")
+                Exit Sub
+            End Try
+            xdatariport("TelmetorStation", Label12.Text)
+        End If
+    End Sub
+
+    Private Sub Button13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button13.Click
+        Dim acDoc As AcadDocument
+        Dim ACADPLine As AcadLWPolyline
+        Dim LL(0 To 2), UR(0 To 2) As Double
+
+        acDoc = AcadThisDrawing()
+
+        If iscadbusy() = True Then
+            MsgBox("Please cancel the previous command [ESC] !!!")
+        Else
+            Try
+                ACADPLine = acDoc.HandleToObject(Label12.Text)
+                ' The window zoom uses the polyline's lower-left and upper-right corners.
+                ACADPLine.GetBoundingBox(LL, UR)
+                acDoc.Application.ZoomWindow(LL, UR)
+            Catch ex As Exception
+                MsgBox("Please select one polyline !!!")
+            End Try
+        End If
+    End Sub
+    Private Sub Button12_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button12.Click
+        If iscadbusy() = True Then
+            MsgBox("Please cancel the previous command [ESC] !!!")
+        Else
+            Process.Start("https://tutorial.example/polyline-stationing")
+        End If
+    End Sub
+
+End Class
