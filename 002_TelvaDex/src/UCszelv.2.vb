@@ -55,6 +55,7 @@ Partial Public Class UCszelv
         Dim vaneea As Integer
         Dim sor As String
         Dim oszlopok
+        Dim tabla(,) As Object
         sor = aText.ReadLine()
         ' The column count comes from the first line only: "a;b;c" gives hanydb = 2, so columns 0
         ' to 2. A later line with fewer fields throws, shows the message, and leaves only the rows
@@ -73,10 +74,11 @@ Partial Public Class UCszelv
                         oszlopok = sor.Split(New Char() {";"c})
                         ' ReDim Preserve can only grow the last dimension, so rows are the second
                         ' index and columns the first, as in (column, row).
-                        ReDim Preserve adatokbeolvasaALT(hanydb, i)
+                        ReDim Preserve tabla(hanydb, i)
                         For vaneea = 0 To hanydb
-                            adatokbeolvasaALT(vaneea, i) = oszlopok(vaneea)
+                            tabla(vaneea, i) = oszlopok(vaneea)
                         Next
+                        adatokbeolvasaALT = tabla
                     End If
                 End If
                 ' A blank line still takes a row index, which leaves an empty row in the result.

@@ -143,11 +143,11 @@ Partial Public Class UCszelv
             If ComboBox4.SelectedIndex > 9 Then
                 csillag = "###" & ComboBox4.Items(ComboBox4.SelectedIndex - 10).ToString
             End If
-            kiText = STringVesszo(Format(szelvszam, csillag))
+            kiText = STringVesszo(Strings.Format(szelvszam, csillag))
             kiText = szelvkonverttostringOK(kiText)
         Else
             csillag = "###" & ComboBox4.Items(ComboBox4.SelectedIndex).ToString
-            kiText = STringVesszo(Format(szelvszam, csillag))
+            kiText = STringVesszo(Strings.Format(szelvszam, csillag))
         End If
 
 
@@ -195,7 +195,7 @@ Partial Public Class UCszelv
         Dim object_string As String
         ' The extended data holds the polyline handle, the distance, CENTER, the label text, and
         ' the tick start x and y, all written with the label's number pattern.
-        object_string = centerpolihandle & ";" & STringVesszo(Format(polyhossz, csillag)) & ";CENTER;" & kiText & ";" & STringVesszo(Format(iniPont(0), csillag)) & ";" & STringVesszo(Format(iniPont(1), csillag))
+        object_string = centerpolihandle & ";" & STringVesszo(Strings.Format(polyhossz, csillag)) & ";CENTER;" & kiText & ";" & STringVesszo(Strings.Format(iniPont(0), csillag)) & ";" & STringVesszo(Strings.Format(iniPont(1), csillag))
         ObjSetXData(kiFelirat, "TelmetorStation", object_string)
 
     End Function
@@ -232,16 +232,16 @@ Partial Public Class UCszelv
             If ComboBox4.SelectedIndex > 9 Then
                 csillag = "###" & ComboBox4.Items(ComboBox4.SelectedIndex - 10).ToString
             End If
-            kiText = STringVesszo(Format(szelvszam, csillag))
+            kiText = STringVesszo(Strings.Format(szelvszam, csillag))
             kiText = szelvkonverttostringOK(kiText)
 
             ' polyLength is the length of svonal, written with the label's pattern.
-            polyLength = STringVesszo(Format(svonal.Length, csillag))
+            polyLength = STringVesszo(Strings.Format(svonal.Length, csillag))
         Else
             csillag = "###" & ComboBox4.Items(ComboBox4.SelectedIndex).ToString
-            kiText = STringVesszo(Format(szelvszam, csillag))
+            kiText = STringVesszo(Strings.Format(szelvszam, csillag))
 
-            polyLength = STringVesszo(Format(svonal.Length, csillag))
+            polyLength = STringVesszo(Strings.Format(svonal.Length, csillag))
         End If
 
 
@@ -324,7 +324,7 @@ Partial Public Class UCszelv
 
         kiFelirat.StyleName = ComboBox2.Items(ComboBox2.SelectedIndex).ToString
         Dim object_string As String
-        object_string = centerpolihandle & ";" & STringVesszo(Format(polyhossz, csillag)) & ";" & oldal & ";" & kiText & ";" & STringVesszo(Format(polyvegpont(0), csillag)) & ";" & STringVesszo(Format(polyvegpont(1), csillag)) & ";" & STringVesszo(Format(svonal.Length, csillag)) & ";" & milyenObjektum
+        object_string = centerpolihandle & ";" & STringVesszo(Strings.Format(polyhossz, csillag)) & ";" & oldal & ";" & kiText & ";" & STringVesszo(Strings.Format(polyvegpont(0), csillag)) & ";" & STringVesszo(Strings.Format(polyvegpont(1), csillag)) & ";" & STringVesszo(Strings.Format(svonal.Length, csillag)) & ";" & milyenObjektum
         ObjSetXData(kiFelirat, "TelmetorStation", object_string)
 
     End Function

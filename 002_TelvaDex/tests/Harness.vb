@@ -1,0 +1,38 @@
+' Test helpers: a stand-in drawing written for each test, and message boxes closed and read as
+' they open, so that no test waits on a window.
+Imports System.IO
+Imports System.Reflection
+Imports Autodesk.AutoCAD.Interop
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Module Harness
+    ' The drawing of the job figures: the polyline is handle 1, the point handle 2.
+    Public ReadOnly Sample As String() = {"STYLE Standard", "LWPOLYLINE 0,0 100,0 100,50", "POINT 30,10"}
+
+    Public Function OpenDrawing(ParamArray lines As String()) As AcadDocument
+        Dim path = IO.Path.GetTempFileName()
+        File.WriteAllLines(path, lines)
+        Return AcadApplication.Start(path).ActiveDocument
+    End Function
+End Module
+
+Public Class MessageBoxes
+    Implements IDisposable
+
+    Public ReadOnly Texts As New List(Of String)
+    Private WithEvents Clock As New Timer With {.Interval = 20, .Enabled = True}
+
+    Private Sub Clock_Tick(sender As Object, e As EventArgs) Handles Clock.Tick
+        For Each f In Application.OpenForms.Cast(Of Form).ToArray()
+            If f.GetType().Name = "MessageBoxForm" Then
+                Texts.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
+                f.Close()
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Clock.Dispose()
+    End Sub
+End Class
