@@ -260,7 +260,7 @@ Partial Public Class UCszelv
     End Sub
 
 
-    Private Sub UCszelv_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub UCszelv_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim acadDocument As Autodesk.AutoCAD.Interop.AcadDocument
         acadDocument = AcadThisDrawing()
         Dim index As Integer
@@ -330,7 +330,7 @@ Partial Public Class UCszelv
         globaCADbusy = "0"
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         Dim acadDocument As Autodesk.AutoCAD.Interop.AcadDocument
         acadDocument = AcadThisDrawing()
 

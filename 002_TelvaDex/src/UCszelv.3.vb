@@ -330,7 +330,7 @@ Partial Public Class UCszelv
     End Function
 
 
-    Private Sub Button4_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub Button4_Click(sender As System.Object, e As System.EventArgs) Handles Button4.Click
         Dim acaddoc As AcadDocument = AcadThisDrawing()
         Dim kijeloltlinessel As AcadSelectionSet
         Dim kijeloltpointsel As AcadSelectionSet
@@ -687,7 +687,7 @@ Partial Public Class UCszelv
 
     End Sub
 
-    Private Sub Button5_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub Button5_Click(sender As System.Object, e As System.EventArgs) Handles Button5.Click
         Dim scount As Integer
         Dim acaddoc As AcadDocument = AcadThisDrawing()
         ' Cleared first so that repeated clicks don't duplicate entries. Styles with an empty name
@@ -706,7 +706,7 @@ Partial Public Class UCszelv
     ''' <summary>
     ''' Only digits, '.' and ',' pass. An empty box passes too, and later gives a height of 0.
     ''' </summary>
-    Private Sub TextBox3_Leave(sender As System.Object, e As System.EventArgs)
+    Private Sub TextBox3_Leave(sender As System.Object, e As System.EventArgs) Handles TextBox3.Leave
         Dim ncolor As System.Drawing.Color
         Dim dmoded As String = "OK"
         Dim L0 As String = "0123456789.,"
@@ -732,7 +732,7 @@ Partial Public Class UCszelv
     ''' A minus sign is allowed here, so negative starting stations pass. The test doesn't check
     ''' where '-' or '.' appear, and text that isn't a number later parses to 0.
     ''' </summary>
-    Private Sub TextBox1_Leave(sender As System.Object, e As System.EventArgs)
+    Private Sub TextBox1_Leave(sender As System.Object, e As System.EventArgs) Handles TextBox1.Leave
         Dim ncolor As System.Drawing.Color
         Dim dmoded As String = "OK"
         Dim L0 As String = "0123456789.,-"

@@ -1,5 +1,5 @@
-' Test helpers: a stand-in drawing written for each test, and message boxes closed and read as
-' they open, so that no test waits on a window.
+' Test helpers: a stand-in drawing written for each test, the panel that the TELVADEX command
+' opens on it, and message boxes closed and read as they open, so that no test waits on a window.
 Imports System.IO
 Imports System.Reflection
 Imports Autodesk.AutoCAD.Interop
@@ -15,6 +15,29 @@ Public Module Harness
         File.WriteAllLines(path, lines)
         Return AcadApplication.Start(path).ActiveDocument
     End Function
+
+    ' Runs TELVADEX as the host does and gives the panel that it opened.
+    Public Function OpenPanel(ParamArray lines As String()) As UCszelv
+        OpenDrawing(lines)
+        Assert.True(Host.RunCommand(GetType(UCszelv).Assembly, "TELVADEX"))
+        Return Application.OpenForms.Cast(Of Form).Last().Controls.OfType(Of UCszelv).Single()
+    End Function
+
+    Public Function Find(uc As UCszelv, name As String) As Object
+        Return uc.Controls.Find(name, True).Single()
+    End Function
+
+    ' Types the lines on the console, then presses the button.
+    Public Sub Click(uc As UCszelv, button As String, ParamArray typed As String())
+        Console.SetIn(New StringReader(String.Join(vbLf, typed) & vbLf))
+        Find(uc, button).PerformClick()
+    End Sub
+
+    Public Sub CloseForms()
+        For Each f In Application.OpenForms.Cast(Of Form).ToArray()
+            f.Close()
+        Next
+    End Sub
 End Module
 
 Public Class MessageBoxes

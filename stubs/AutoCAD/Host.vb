@@ -38,7 +38,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             AddHandler formToShow.FormClosed,
                 Sub()
                     openDialogs -= 1
-                    If openDialogs = 0 Then System.Windows.Forms.Application.ExitThread()
+                    If openDialogs = 0 AndAlso System.Windows.Forms.Application.MessageLoop Then System.Windows.Forms.Application.ExitThread()
                 End Sub
             formToShow.Show()
         End Sub
