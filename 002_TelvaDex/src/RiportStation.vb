@@ -9,6 +9,8 @@ Public Class RiportStation
         Me.DataGridView1 = New System.Windows.Forms.DataGridView()
         Me.DataGridView1.Name = "DataGridView1"
         Me.DataGridView1.Dock = System.Windows.Forms.DockStyle.Fill
+        ' A report: it has no row for new entries.
+        Me.DataGridView1.AllowUserToAddRows = False
         Me.DataGridView1.Columns.Add("Station", "Station")
         Me.DataGridView1.Columns.Add("Side", "Side")
         Me.DataGridView1.Columns.Add("X", "X")

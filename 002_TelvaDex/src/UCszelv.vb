@@ -291,7 +291,7 @@ Partial Public Class UCszelv
 
             Next
 
-            For k = 0 To j - 2
+            For k = 0 To j - 1
                 New_Bound.DataGridView1.Rows.Add()
             Next
 

@@ -13,6 +13,8 @@ Public Module Harness
     Public Function OpenDrawing(ParamArray lines As String()) As AcadDocument
         Dim path = IO.Path.GetTempFileName()
         File.WriteAllLines(path, lines)
+        ' A new AutoCAD session: the plug-in attaches to it afresh.
+        TheApp.Close()
         Return AcadApplication.Start(path).ActiveDocument
     End Function
 

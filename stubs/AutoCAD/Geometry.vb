@@ -11,6 +11,13 @@ Namespace Autodesk.AutoCAD.Geometry
             Me.Y = y
             Me.Z = z
         End Sub
+
+        ' The coordinates by index: 0 is X, 1 is Y, 2 is Z.
+        Default Public ReadOnly Property Item(i As Integer) As Double
+            Get
+                Return {X, Y, Z}(i)
+            End Get
+        End Property
     End Structure
 
     Public Structure Vector3d

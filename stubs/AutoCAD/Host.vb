@@ -31,6 +31,9 @@ End Namespace
 Namespace Autodesk.AutoCAD.ApplicationServices
     Public NotInheritable Class Application
         Private Shared openDialogs As Integer
+        ' Set while the host's message loop runs (Mono's Application.MessageLoop turns False after a
+        ' message box).
+        Friend Shared HostLoop As Boolean
 
         ' Shows the form without blocking; the host's message loop ends when the last one closes.
         Public Shared Sub ShowModelessDialog(formToShow As Form)
@@ -38,7 +41,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             AddHandler formToShow.FormClosed,
                 Sub()
                     openDialogs -= 1
-                    If openDialogs = 0 AndAlso System.Windows.Forms.Application.MessageLoop Then System.Windows.Forms.Application.ExitThread()
+                    If openDialogs = 0 AndAlso HostLoop Then System.Windows.Forms.Application.ExitThread()
                 End Sub
             formToShow.Show()
         End Sub
@@ -62,7 +65,10 @@ Public Module Host
             Console.Error.WriteLine("Unknown command: " & args(2))
             Return 1
         End If
-        If Autodesk.AutoCAD.ApplicationServices.Application.HasDialogs Then System.Windows.Forms.Application.Run()
+        If Autodesk.AutoCAD.ApplicationServices.Application.HasDialogs Then
+            Autodesk.AutoCAD.ApplicationServices.Application.HostLoop = True
+            System.Windows.Forms.Application.Run()
+        End If
         app.ActiveDocument.Print(Console.Out)
         Return 0
     End Function
