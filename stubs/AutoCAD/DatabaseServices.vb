@@ -8,7 +8,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public Enum OpenMode
         ForRead
-        ForWrite
     End Enum
 
     Public Structure Handle
