@@ -97,12 +97,16 @@ Namespace Autodesk.AutoCAD.Interop
             entity.Erased = True
         End Sub
 
-        ' Handles are hexadecimal text; an unknown or erased handle throws.
+        ' The entity under the handle (hexadecimal text), or Nothing where none is in the drawing.
+        Friend Function Find(handle As String) As AcadObject
+            Return list.FirstOrDefault(Function(e) String.Equals(e.Handle, handle, StringComparison.OrdinalIgnoreCase))
+        End Function
+
+        ' An unknown or erased handle throws.
         Public Function HandleToObject(Handle As String) As AcadObject
-            For Each e In list
-                If String.Equals(e.Handle, Handle, StringComparison.OrdinalIgnoreCase) Then Return e
-            Next
-            Throw New ArgumentException("Unknown handle: " & Handle)
+            Dim e = Find(Handle)
+            If e Is Nothing Then Throw New ArgumentException("Unknown handle: " & Handle)
+            Return e
         End Function
 
         ' Reads a drawing file: one entity a line, points as x,y or x,y,z, angles in degrees.
@@ -131,7 +135,7 @@ Namespace Autodesk.AutoCAD.Interop
             Return Double.Parse(s, CultureInfo.InvariantCulture)
         End Function
 
-        Private Shared Function ParsePoint(s As String) As Double()
+        Friend Shared Function ParsePoint(s As String) As Double()
             Dim c = s.Split(","c)
             If c.Length < 2 Then Return Nothing
             Return New Double() {Num(c(0)), Num(c(1)), If(c.Length > 2, Num(c(2)), 0)}
@@ -216,7 +220,7 @@ Namespace Autodesk.AutoCAD.Interop
             Dim line = Console.In.ReadLine()
             If line Is Nothing Then Return
             For Each h In line.Split(New Char() {" "c, ","c}, StringSplitOptions.RemoveEmptyEntries)
-                Dim e = doc.Entities.FirstOrDefault(Function(x) String.Equals(x.Handle, h, StringComparison.OrdinalIgnoreCase))
+                Dim e = doc.Find(h)
                 If e IsNot Nothing AndAlso Passes(e, FilterType, FilterData) AndAlso Not items.Contains(e) Then items.Add(e)
             Next
         End Sub
@@ -244,9 +248,9 @@ Namespace Autodesk.AutoCAD.Interop
         Public Function GetPoint(Optional Point As Object = Nothing, Optional Prompt As Object = Nothing) As Object
             Dim line = Console.In.ReadLine()
             If String.IsNullOrWhiteSpace(line) Then Throw New OperationCanceledException("Cancelled")
-            Dim c = line.Trim().Split(","c)
-            Return New Double() {Double.Parse(c(0), CultureInfo.InvariantCulture), Double.Parse(c(1), CultureInfo.InvariantCulture),
-                                 If(c.Length > 2, Double.Parse(c(2), CultureInfo.InvariantCulture), 0)}
+            Dim p = AcadDocument.ParsePoint(line.Trim())
+            If p Is Nothing Then Throw New FormatException("Not a point: " & line)
+            Return p
         End Function
     End Class
 
