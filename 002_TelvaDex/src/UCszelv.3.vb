@@ -719,12 +719,10 @@ Partial Public Class UCszelv
         If Val(TextBox3.Text) < 0 Or dmoded = "NEM" Then
             ncolor = TextBox3.BackColor
             ' The red shows only while the modal message box is open; after it closes, the colour
-            ' is restored and focus is returned.
+            ' is restored.
             TextBox3.BackColor = System.Drawing.Color.Red
             MsgBox("Label height must be greater than zero.")
             TextBox3.BackColor = ncolor
-            TextBox3.Focus()
-            TextBox3.Select()
         End If
     End Sub
 
@@ -747,8 +745,6 @@ Partial Public Class UCszelv
             TextBox1.BackColor = System.Drawing.Color.Red
             MsgBox("The starting station is a valid double !!!")
             TextBox1.BackColor = ncolor
-            TextBox1.Focus()
-            TextBox1.Select()
         End If
 
     End Sub

@@ -27,9 +27,6 @@ Partial Public Class UCszelv
             TextBox4.BackColor = Color.Red
             MsgBox("Sample line length must be greater or equal than zero.")
             TextBox4.BackColor = regiszin
-            ' Focus returns to the box so the value can be corrected.
-            TextBox4.Focus()
-            TextBox4.Select()
 
             Exit Sub
 
