@@ -247,14 +247,14 @@ Partial Public Class UCszelv
                         If ComboBox3.SelectedIndex = 1 Then
                             Acadline2.Rotate(kezdopont, -Math.PI / 2)
                         End If
-                        feliratlerakasa(Acadline1, szogj, FelirattavnoveltB, tavvegpont, "LEFT", polyline1.Handle)
+                        feliratlerakasa(Acadline1, szogj, FelirattavnoveltB, globkhossz, "LEFT", polyline1.Handle)
                     Else
                         'Felirat mindig BAAAAAAAAAAAAAA
                         Acadline1.Rotate(kezdopont, -Math.PI / 2)
                         If ComboBox3.SelectedIndex = 1 Then
                             Acadline2.Rotate(kezdopont, Math.PI / 2)
                         End If
-                        feliratlerakasa(Acadline1, szogj, FelirattavnoveltB, tavvegpont, "RIGHT", polyline1.Handle)
+                        feliratlerakasa(Acadline1, szogj, FelirattavnoveltB, globkhossz, "RIGHT", polyline1.Handle)
                     End If
 
                     If (atadlohossz = "IGEN") Or (ComboBox3.SelectedIndex = 2) Then

@@ -255,14 +255,14 @@ Partial Public Class UCszelv
                         If ComboBox3.SelectedIndex = 1 Then
                             Vonalszelveny2.Rotate(selpoint, -Math.PI / 2)
                         End If
-                        feliratlerakasa(Vonalszelveny, vonalszog, extend, distance, "LEFT", pline.Handle)
+                        feliratlerakasa(Vonalszelveny, vonalszog, extend, globkhossz, "LEFT", pline.Handle)
                     Else
 
                         Vonalszelveny.Rotate(selpoint, -Math.PI / 2)
                         If Me.ComboBox3.SelectedIndex = 1 Then
                             Vonalszelveny2.Rotate(selpoint, Math.PI / 2)
                         End If
-                        feliratlerakasa(Vonalszelveny, vonalszog, extend, distance, "RIGHT", pline.Handle)
+                        feliratlerakasa(Vonalszelveny, vonalszog, extend, globkhossz, "RIGHT", pline.Handle)
                     End If
 
                     If ipline = "IGEN" Or Me.ComboBox3.SelectedIndex = 2 Then

@@ -84,6 +84,18 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub VerticesRecordTheStartTicksOwnDistance()
+        For Each button In {"Button1", "Button7"}
+            Dim uc = Ready()
+            Click(uc, "Button6", "20,0")
+            Click(uc, button)
+            Dim start = Doc().Entities.OfType(Of AcadText).Single(Function(t) t.TextString = "0+000.00")
+            Assert.Equal("1;20.00;CENTER;0+000.00;20.00;0.00", XData(start))
+            CloseForms()
+        Next
+    End Sub
+
+    <Fact>
     Public Sub IntervalLabelsFromTheStartPointAndBack()
         Dim uc = Ready()
         Find(uc, "TextBox5").Text = "40"
