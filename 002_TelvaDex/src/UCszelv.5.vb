@@ -613,10 +613,10 @@ Partial Public Class UCszelv
                         ' side test and is deleted after labelling.
                         Vonalszelveny2.Rotate(selpoint, Math.PI / 2)
 
-                        ' Angles are rounded to whole radians before comparing. For example, 1.4
-                        ' and 1.7 become 1 and 2, the difference of 1 is under π/2, and the label
-                        ' goes LEFT.
-                        If Math.Abs(Math.Round(Vonalszelveny.Angle) - Math.Round(Vonalszelveny2.Angle)) < Math.PI / 2 Then
+                        ' The angles are compared through the cosine of their difference, so
+                        ' the wrap at 0 counts. For example, 6.2 and 0.3 lie under π/2 apart, and
+                        ' the label goes LEFT.
+                        If Math.Cos(Vonalszelveny.Angle - Vonalszelveny2.Angle) > 0 Then
                             vonalszog = Vonalszelveny.Angle - Math.PI / 2
                             feliratlerakasaPONTRA(Vonalszelveny, vonalszog, distance - globkhossz + extend, distance, "LEFT", pline.Handle, "Jelölt pont")
                         Else

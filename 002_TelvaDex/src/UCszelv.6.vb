@@ -237,10 +237,11 @@ Partial Public Class UCszelv
 
                                     ANYPoint2.Rotate(klpont, (Math.PI / 2))
                                     ' Rotating the tangent copy by +90° about the foot gives the
-                                    ' left-hand normal. If the offset line's rounded angle is
-                                    ' within 90° of it, the object counts as LEFT, otherwise
-                                    ' RIGHT.
-                                    If Math.Abs(Math.Round(ANYPoint.Angle) - Math.Round(ANYPoint2.Angle)) < (Math.PI / 2) Then
+                                    ' left-hand normal. If the offset line's angle is within
+                                    ' 90° of it either way round 0 (the cosine of the
+                                    ' difference is positive), the object counts as LEFT,
+                                    ' otherwise RIGHT.
+                                    If Math.Cos(ANYPoint.Angle - ANYPoint2.Angle) > 0 Then
                                         forgszog = ANYPoint.Angle - (Math.PI / 2)
                                         ' The station is the distance along the polyline, minus
                                         ' globkhossz, plus the start station from TextBox1. For

@@ -141,6 +141,12 @@ Public Class JobTests
         Assert.Equal("1;30.00;LEFT;0+030.00;30.00;10.00;10.00;Jelölt pont", XData(texts(0)))
         Assert.Equal("1", XData(texts(1)))
         Assert.Equal("1;30.00;RIGHT;0+030.00;30.00;-10.00;10.00;Jelölt pont", XData(texts(2)))
+
+        ' Beyond the corner of a right turn: left of both legs, though the normal's angle is 0.
+        uc = Ready("STYLE Standard", "LWPOLYLINE 0,0 100,0 100,-50")
+        Find(uc, "CheckBox1").Checked = True
+        Click(uc, "Button8", "110,10", "")
+        Assert.Equal("1;100.00;LEFT;0+100.00;110.00;10.00;14.14;Jelölt pont", XData(Doc().Entities.OfType(Of AcadText).First()))
     End Sub
 
     <Fact>
@@ -151,6 +157,10 @@ Public Class JobTests
         Dim found = Doc().Entities.OfType(Of AcadText).Select(Function(t) t.TextString & " " & XData(t).Split({";"c}, 8)(7))
         Assert.Equal({"0+030.00 POINT", "0+010.00 LINE", "0+040.00 LINE", "0+050.00 CIRCLE", "0+075.00 ARC", "0+070.00 ARC",
                       "0+020.00 3D POLYLINE", "0+060.00 BLOCK;TREE;Oak;12"}, found)
+
+        uc = Ready("STYLE Standard", "LWPOLYLINE 0,0 100,0 100,-50", "POINT 110,10")
+        Click(uc, "Button9", "2")
+        Assert.Equal("1;100.00;LEFT;0+100.00;110.00;10.00;14.14;POINT", XData(Doc().Entities.OfType(Of AcadText).Single()))
     End Sub
 
     <Fact>
