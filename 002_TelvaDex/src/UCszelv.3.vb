@@ -77,7 +77,11 @@ Partial Public Class UCszelv
             For Each selectedpolyline In kijeloltlinessel
                 valasztottpolyline = selectedpolyline
             Next
+        Else
+            MsgBox("Please select one polyline !!!")
+            Exit Sub
         End If
+        If kivalsztottponit Is Nothing Then Exit Sub
 
 
         vision_Res = kivalsztottponit.Coordinates
