@@ -520,6 +520,7 @@ Partial Public Class UCszelv
                     ' was zero or when ComboBox3 option 2 asks for labels without ticks.
                     If mastersorolt = "IGEN" Or ComboBox3.SelectedIndex = 2 Then
                         vonalLine.Delete()
+                        If ComboBox3.SelectedIndex = 1 Then vegVonalLine.Delete()
                     End If
 
                 End If
@@ -571,6 +572,7 @@ Partial Public Class UCszelv
 
             If mastersorolt = "IGEN" Or ComboBox3.SelectedIndex = 2 Then
                 vonalLine.Delete()
+                If ComboBox3.SelectedIndex = 1 Then vegVonalLine.Delete()
             End If
 
             ' Ticks before the offset point run backwards from globkhossz in interval steps while
@@ -633,6 +635,7 @@ Partial Public Class UCszelv
 
                             If mastersorolt = "IGEN" Or ComboBox3.SelectedIndex = 2 Then
                                 vonalLine.Delete()
+                                If ComboBox3.SelectedIndex = 1 Then vegVonalLine.Delete()
                             End If
                         End If
 
@@ -681,6 +684,7 @@ Partial Public Class UCszelv
 
                 If mastersorolt = "IGEN" Or ComboBox3.SelectedIndex = 2 Then
                     vonalLine.Delete()
+                    If ComboBox3.SelectedIndex = 1 Then vegVonalLine.Delete()
                 End If
 
             End If

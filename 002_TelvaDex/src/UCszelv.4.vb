@@ -213,6 +213,7 @@ Partial Public Class UCszelv
                         End If
                         If (atadlohossz = "IGEN") Or (ComboBox3.SelectedIndex = 2) Then
                             Acadline1.Delete()
+                            If ComboBox3.SelectedIndex = 1 Then Acadline2.Delete()
                         End If
 
                     End If
@@ -259,6 +260,7 @@ Partial Public Class UCszelv
 
                     If (atadlohossz = "IGEN") Or (ComboBox3.SelectedIndex = 2) Then
                         Acadline1.Delete()
+                        If ComboBox3.SelectedIndex = 1 Then Acadline2.Delete()
                     End If
                 End If
 
@@ -304,6 +306,7 @@ Partial Public Class UCszelv
                 End If
                 If (atadlohossz = "IGEN") Or (ComboBox3.SelectedIndex = 2) Then
                     Acadline1.Delete()
+                    If ComboBox3.SelectedIndex = 1 Then Acadline2.Delete()
                 End If
 
             Catch ex As Exception

@@ -214,6 +214,7 @@ Partial Public Class UCszelv
                         ' "IGEN" flag or ComboBox3 index 2, only the label remains.
                         If ipline = "IGEN" Or Me.ComboBox3.SelectedIndex = 2 Then
                             Vonalszelveny.Delete()
+                            If Me.ComboBox3.SelectedIndex = 1 Then Vonalszelveny2.Delete()
                         End If
                     End If
                 Next
@@ -267,6 +268,7 @@ Partial Public Class UCszelv
 
                     If ipline = "IGEN" Or Me.ComboBox3.SelectedIndex = 2 Then
                         Vonalszelveny.Delete()
+                        If Me.ComboBox3.SelectedIndex = 1 Then Vonalszelveny2.Delete()
                     End If
                 End If
                 '----------------------------------------------------
@@ -324,6 +326,7 @@ Partial Public Class UCszelv
                 End If
                 If ipline = "IGEN" Or Me.ComboBox3.SelectedIndex = 2 Then
                     Vonalszelveny.Delete()
+                    If Me.ComboBox3.SelectedIndex = 1 Then Vonalszelveny2.Delete()
                 End If
 
             Catch ex As Exception
@@ -472,6 +475,7 @@ Partial Public Class UCszelv
                         End If
                         If ipline = "IGEN" Or Me.ComboBox3.SelectedIndex = 2 Then
                             Vonalszelveny.Delete()
+                            If Me.ComboBox3.SelectedIndex = 1 Then Vonalszelveny2.Delete()
                         End If
 
                     End If
