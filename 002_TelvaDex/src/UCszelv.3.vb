@@ -712,7 +712,8 @@ Partial Public Class UCszelv
     End Sub
 
     ''' <summary>
-    ''' Only digits, '.' and ',' pass. An empty box passes too, and later gives a height of 0.
+    ''' Only digits, '.' and ',' pass, and the height must be above zero, so 0 or an empty box
+    ''' is flagged too. A ',' counts as the decimal point here, so 0,5 passes.
     ''' </summary>
     Private Sub TextBox3_Leave(sender As System.Object, e As System.EventArgs) Handles TextBox3.Leave
         Dim ncolor As System.Drawing.Color
@@ -724,7 +725,7 @@ Partial Public Class UCszelv
             L0char = Mid(TextBox3.Text, scount, 1)
             If InStr(L0, L0char, CompareMethod.Text) <= 0 Then dmoded = "NEM"
         Next
-        If Val(TextBox3.Text) < 0 Or dmoded = "NEM" Then
+        If Val(Replace(TextBox3.Text, ",", ".")) <= 0 Or dmoded = "NEM" Then
             ncolor = TextBox3.BackColor
             ' The red shows only while the modal message box is open; after it closes, the colour
             ' is restored.

@@ -266,8 +266,8 @@ Partial Public Class UCszelv
 
         Next
 
-        If MAXMEZO > 50 Then
-            MAXMEZO = 50
+        If MAXMEZO > 51 Then
+            MAXMEZO = 51
         End If
 
         ' With no stored records no report window is shown.
