@@ -5,7 +5,6 @@ Imports Microsoft.VisualBasic.Constants
 Imports System.Drawing.Color
 Imports Autodesk.AutoCAD.Interop
 Imports Autodesk.AutoCAD.Interop.Common
-Imports OrnekAutoCADArayuzuNetWindowed.AutoCAD
 
 Partial Public Class UCszelv
     Inherits System.Windows.Forms.UserControl
