@@ -8,7 +8,7 @@ Public Class TheApp
             If IsNothing(Acad) Then
                 ' Attaches only to an already running AutoCAD; if none is running, this returns
                 ' False.
-                Acad = CType(GetObject(, "Autocad.Application.19"), Autodesk.AutoCAD.Interop.IAcadApplication)
+                Acad = GetObject(, "Autocad.Application.19")
             End If
 
         Catch e As Exception

@@ -89,7 +89,7 @@ Partial Public Class UCszelv
                     'I Vonalszakasz kiírása
                     '----------------------------------------------------
                     tempArr = polytorest(pline.Handle, New Autodesk.AutoCAD.Geometry.Point3d(ocs(j), ocs(j + 1), 0.0))
-                    distance = CDbl(tempArr(2)) 'Get distance to point from start point selected
+                    distance = tempArr(2) 'Get distance to point from start point selected
 
                     ' Only points before the end are marked here; the end point is handled in
                     ' section III.
@@ -282,7 +282,7 @@ Partial Public Class UCszelv
                 tempArr = polytorest(pline.Handle, New Autodesk.AutoCAD.Geometry.Point3d(ocs(ocs.length - 2), ocs(ocs.length - 1), 0.0)) 'Call polylineből kilépni
                 ' Marks the last vertex, which the vertex loop skips because its distance is not
                 ' below Length. The labels use pline.Length instead of this distance.
-                distance = CDbl(tempArr(2))
+                distance = tempArr(2)
 
                 selpoint(0) = CType(tempArr(0), Autodesk.AutoCAD.Geometry.Point3d).X
                 selpoint(1) = CType(tempArr(0), Autodesk.AutoCAD.Geometry.Point3d).Y
@@ -419,13 +419,13 @@ Partial Public Class UCszelv
                     End If
 
                     oDoc.Utility.Prompt("Specify point along the polyline: [ESC] :")
-                    ' GetPoint returns a Variant, so it is cast to Double(). Z is dropped and the
-                    ' point is projected at 0.
-                    selpdbl1 = CType(oDoc.Utility.GetPoint(), Double())
+                    ' GetPoint returns the point as x, y, z. Z is dropped and the point is
+                    ' projected at 0.
+                    selpdbl1 = oDoc.Utility.GetPoint()
                     Dim point As New Autodesk.AutoCAD.Geometry.Point3d(selpdbl1(0), selpdbl1(1), 0.0)
                     tempArr = polypont2(pline.Handle, point) 'Call polylineből kilépni
 
-                    distance = CDbl(tempArr(2)) 'Get distance to point from start point selected
+                    distance = tempArr(2) 'Get distance to point from start point selected
 
                     ' Set after the first pick, so later clicks on any button are refused until
                     ' the loop ends.
@@ -579,12 +579,12 @@ Partial Public Class UCszelv
                     End If
 
                     oDoc.Utility.Prompt("Specify point along the polyline: [ESC] :")
-                    selpdbl1 = CType(oDoc.Utility.GetPoint(), Double())
+                    selpdbl1 = oDoc.Utility.GetPoint()
                     globaCADbusy = "1"
                     Dim point As New Autodesk.AutoCAD.Geometry.Point3d(selpdbl1(0), selpdbl1(1), 0.0)
                     tempArr = polypont2(pline.Handle, point) 'Call polylineből kilépni
 
-                    distance = CDbl(tempArr(2)) 'Get distance to point from start point selected
+                    distance = tempArr(2) 'Get distance to point from start point selected
 
                     ' Unlike the plain pick loop, a point that projects onto the start (distance
                     ' 0) is also skipped.

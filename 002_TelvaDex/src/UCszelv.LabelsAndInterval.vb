@@ -707,8 +707,8 @@ Partial Public Class UCszelv
                 ComboBox2.Items.Add(acaddoc.TextStyles.Item(scount).Name)
             End If
         Next
-        ' The string "0" is converted to index 0. This throws if no style was added.
-        ComboBox2.SelectedIndex = "0"
+        ' Index 0 is the first style. This throws if no style was added.
+        ComboBox2.SelectedIndex = 0
     End Sub
 
     ''' <summary>

@@ -145,7 +145,7 @@ Partial Public Class UCszelv
     Function szelvkonverttostring(ByVal szelvenyertekOK As Double)
         Dim szelvenyertekOK_I As Integer
         ' Math.Round uses banker's rounding, so 2.5 becomes 2 and 3.5 becomes 4.
-        szelvenyertekOK_I = Math.Round(Math.Round(szelvenyertekOK))
+        szelvenyertekOK_I = Math.Round(szelvenyertekOK)
         Dim szelvenyertek As String = szelvenyertekOK_I.ToString
 
         If szelvenyertek.Length = 1 Then szelvenyertek = "000+00" + szelvenyertek
@@ -271,8 +271,8 @@ Partial Public Class UCszelv
 
             End If
         Next
-        ' Needs at least one named text style. The string index is converted to an integer.
-        Me.ComboBox2.SelectedIndex = "0"
+        ' Needs at least one named text style.
+        Me.ComboBox2.SelectedIndex = 0
 
 
         ' Indexes 0 to 4 are plain decimals, 5 to 9 the "0+000" forms and 10 to 14 the "0+00"
@@ -298,9 +298,9 @@ Partial Public Class UCszelv
         Me.ComboBox4.Items.Add("0+00.0000")
 
         ' The default, index 7, is "0+000.00".
-        Me.ComboBox4.SelectedIndex = "7"
+        Me.ComboBox4.SelectedIndex = 7
 
-        Me.TextBox3.Text = 1
+        Me.TextBox3.Text = "1"
 
         ComboBox1.Items.Add("Left perpendicular")
         ComboBox1.Items.Add("Left perpendicular reverse")
@@ -311,12 +311,12 @@ Partial Public Class UCszelv
         ComboBox1.Items.Add("Right parallel")
         ComboBox1.Items.Add("Right parallel reverse")
 
-        Me.ComboBox1.SelectedIndex = "0"
+        Me.ComboBox1.SelectedIndex = 0
 
         ComboBox3.Items.Add("One side")
         ComboBox3.Items.Add("Both sides")
         ComboBox3.Items.Add("None")
-        Me.ComboBox3.SelectedIndex = "0"
+        Me.ComboBox3.SelectedIndex = 0
 
         Me.Label11.Text = "Not selected"
         Me.Label12.Text = "HANDLE"
