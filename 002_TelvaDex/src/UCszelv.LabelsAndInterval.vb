@@ -398,7 +398,7 @@ Partial Public Class UCszelv
         Dim pontGarat As Autodesk.AutoCAD.Geometry.Point3d
         Dim iranGarat As Autodesk.AutoCAD.Geometry.Vector3d
 
-        Dim kivalaztottTavolsagDB, kivalaztottTavolsag As Double
+        Dim kivalaztottTavolsag As Double
         Dim elsoIras(1), masodIras(1) As Double
         Dim feliratIranygarat As Object
 
@@ -409,9 +409,8 @@ Partial Public Class UCszelv
         Dim harmadIras(1) As Double
 
         ' A starting station that is not a number leaves 0.
-        Double.TryParse(TextBox1.Text, kivalaztottTavolsagDB)
+        Double.TryParse(TextBox1.Text, kivalaztottTavolsag)
 
-        kivalaztottTavolsag = kivalaztottTavolsagDB
         If Label11.Text = "Not selected" Then
             MsgBox("Please select one polyline !!!")
             Exit Sub

@@ -125,7 +125,6 @@ Partial Public Class UCszelv
         Dim ujkezdopont(0 To 2) As Double
         Dim ujvegpont(0 To 2) As Double
         Dim tomb(0 To 4)
-        Dim Pontko1, PontV1
         Dim Point1 As Point3d
         Dim Point2 As Point3d
         Dim Vector1 As Vector3d
@@ -226,12 +225,10 @@ Partial Public Class UCszelv
                     ' The start tick is placed at globkhossz along the polyline. Its label is just
                     ' the offset, because its own distance from the start is zero.
                     tomb = polybeoszt(polyline1.Handle, globkhossz)
-                    Pontko1 = tomb(0) 'kezdő beosztó pont helye
-                    Point2 = Pontko1
+                    Point2 = tomb(0) 'kezdő beosztó pont helye
                     kezdopont(0) = Point2.X
                     kezdopont(1) = Point2.Y
-                    PontV1 = tomb(1) 'vektorhely
-                    Vector1 = PontV1
+                    Vector1 = tomb(1) 'vektorhely
                     vegpont2(0) = Vector1.X + Point2.X
                     vegpont2(1) = Vector1.Y + Point2.Y
                     szamitottont = pontvisszafromszogtavolsag(kezdopont(0), kezdopont(1), valasztotthosszszam, vonalszogfromtwopoints(kezdopont, vegpont2))
