@@ -114,7 +114,7 @@ Partial Public Class UCszelv
         Dim kutyu As String
         Dim kutsplit As Object
 
-        Dim DWGFileName As AcadDocument = AcadThisDrawing()
+        Dim DWGFile As AcadDocument = AcadThisDrawing()
         intCode(0) = 1001
         varValue(0) = "TelmetorStation"
 
@@ -122,7 +122,7 @@ Partial Public Class UCszelv
         ' removed first.
         SelectionSetdelete("SSXD")
 
-        Dim SSetObj As AcadSelectionSet = DWGFileName.SelectionSets.Add("SSXD")
+        Dim SSetObj As AcadSelectionSet = DWGFile.SelectionSets.Add("SSXD")
 
         ' The 1001 filter keeps only objects carrying xdata under the TelmetorStation application
         ' name.
@@ -214,15 +214,15 @@ Partial Public Class UCszelv
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
-        Dim New_Bound As New RiportStation
+        Dim riport As New RiportStation
 
-        Dim DWGFileName As AcadDocument = AcadThisDrawing()
+        Dim DWGFile As AcadDocument = AcadThisDrawing()
         intCode(0) = 1001
         varValue(0) = "TelmetorStation"
 
         SelectionSetdelete("SSXD")
 
-        Dim SSetObj As AcadSelectionSet = DWGFileName.SelectionSets.Add("SSXD")
+        Dim SSetObj As AcadSelectionSet = DWGFile.SelectionSets.Add("SSXD")
 
         SSetObj.Select(ACSELECT.acSelectionSetAll, , , intCode, varValue)
 
@@ -286,12 +286,12 @@ Partial Public Class UCszelv
                 txtTablaColumn.AutoSizeMode = DataGridViewAutoSizeColumnMode.AllCells
                 txtTablaColumn.Name = "ATT" + k.ToString
                 txtTablaColumn.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
-                New_Bound.DataGridView1.Columns.Add(txtTablaColumn)
+                riport.DataGridView1.Columns.Add(txtTablaColumn)
 
             Next
 
             For k = 0 To j - 1
-                New_Bound.DataGridView1.Rows.Add()
+                riport.DataGridView1.Rows.Add()
             Next
 
 
@@ -304,22 +304,22 @@ Partial Public Class UCszelv
 
                 ' Fields are placed out of order: field 3 first, then field 2, fields 4 to 7, and
                 ' fields from 8 on in the added columns.
-                New_Bound.DataGridView1.Rows(k).Cells(0).Value = TelmetorStation(3, k)
-                New_Bound.DataGridView1.Rows(k).Cells(1).Value = TelmetorStation(2, k)
-                New_Bound.DataGridView1.Rows(k).Cells(2).Value = TelmetorStation(4, k)
-                New_Bound.DataGridView1.Rows(k).Cells(3).Value = TelmetorStation(5, k)
-                New_Bound.DataGridView1.Rows(k).Cells(4).Value = TelmetorStation(6, k)
-                New_Bound.DataGridView1.Rows(k).Cells(5).Value = TelmetorStation(7, k)
+                riport.DataGridView1.Rows(k).Cells(0).Value = TelmetorStation(3, k)
+                riport.DataGridView1.Rows(k).Cells(1).Value = TelmetorStation(2, k)
+                riport.DataGridView1.Rows(k).Cells(2).Value = TelmetorStation(4, k)
+                riport.DataGridView1.Rows(k).Cells(3).Value = TelmetorStation(5, k)
+                riport.DataGridView1.Rows(k).Cells(4).Value = TelmetorStation(6, k)
+                riport.DataGridView1.Rows(k).Cells(5).Value = TelmetorStation(7, k)
 
                 For i = 0 To MAXMEZO - 9
 
-                    New_Bound.DataGridView1.Rows(k).Cells(6 + i).Value = TelmetorStation(8 + i, k)
+                    riport.DataGridView1.Rows(k).Cells(6 + i).Value = TelmetorStation(8 + i, k)
 
                 Next
 
             Next
 
-            New_Bound.Show()
+            riport.Show()
         Else
 
 
@@ -373,12 +373,12 @@ Partial Public Class UCszelv
 
     Public Sub SelectionSetdelete(ByVal ssname As String)
 
-        Dim DWGFileName As AcadDocument = AcadThisDrawing()
+        Dim DWGFile As AcadDocument = AcadThisDrawing()
 
-        Dim As_Bound As AcadSelectionSet
-        For Each As_Bound In DWGFileName.SelectionSets
-            If As_Bound.Name = ssname Then
-                As_Bound.Delete()
+        Dim SSetObj As AcadSelectionSet
+        For Each SSetObj In DWGFile.SelectionSets
+            If SSetObj.Name = ssname Then
+                SSetObj.Delete()
                 ' Names are unique, and the collection has changed after Delete, so the loop stops
                 ' here.
                 Exit For
@@ -388,7 +388,7 @@ Partial Public Class UCszelv
 
     Public Function ssselectSCR(dataValStr As String, ByVal kivhalm As String, ByVal promptAC As String)
 
-        Dim DWGFileName As AcadDocument = AcadThisDrawing()
+        Dim DWGFile As AcadDocument = AcadThisDrawing()
 
         Dim dataType(0) As Short
         Dim dataValue(0) As Object
@@ -401,8 +401,8 @@ Partial Public Class UCszelv
         ' Nothing if Add failed.
         Try
             SelectionSetdelete(kivhalm)
-            ssetobj = DWGFileName.SelectionSets.Add(kivhalm)
-            DWGFileName.Utility.Prompt(promptAC)
+            ssetobj = DWGFile.SelectionSets.Add(kivhalm)
+            DWGFile.Utility.Prompt(promptAC)
             ssetobj.SelectOnScreen(dataType, dataValue)
 
         Catch ex As Exception
@@ -415,13 +415,13 @@ Partial Public Class UCszelv
 
     Public Function ssselectSCRALL(ByVal kivhalm As String, ByVal promptAC As String)
 
-        Dim DWGFileName As AcadDocument = AcadThisDrawing()
+        Dim DWGFile As AcadDocument = AcadThisDrawing()
 
         Dim ssetobj As AcadSelectionSet = Nothing
         Try
             SelectionSetdelete(kivhalm)
-            ssetobj = DWGFileName.SelectionSets.Add(kivhalm)
-            DWGFileName.Utility.Prompt(promptAC)
+            ssetobj = DWGFile.SelectionSets.Add(kivhalm)
+            DWGFile.Utility.Prompt(promptAC)
             ssetobj.SelectOnScreen()
 
         Catch ex As Exception
