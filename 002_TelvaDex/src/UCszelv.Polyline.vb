@@ -375,12 +375,12 @@ Partial Public Class UCszelv
     Public Function Per2Poly(ByVal polyhandle As String, ByVal basePt As Point3d)
         ' AutoCAD drawing database
 
-        Dim acDoc As Database
+        Dim acCurDb As Database
 
-        acDoc = HostApplicationServices.WorkingDatabase()
+        acCurDb = HostApplicationServices.WorkingDatabase()
 
 
-        Dim acTrans As Transaction = acDoc.TransactionManager.StartTransaction()
+        Dim acTrans As Transaction = acCurDb.TransactionManager.StartTransaction()
 
         Dim lngGripID As Long
         Dim ObjId As ObjectId
@@ -400,7 +400,7 @@ Partial Public Class UCszelv
         Try
             ' With False, a handle that is not in the database is not created, so the lookup
             ' throws and the Catch aborts. The unfilled slots of pontok then come back as Nothing.
-            ObjId = acDoc.GetObjectId(False, handle, 0)
+            ObjId = acCurDb.GetObjectId(False, handle, 0)
             Dim acLWPoly As Polyline = acTrans.GetObject(ObjId, OpenMode.ForRead)
             ' False means the polyline is not extended, so the point snaps to the nearest spot on
             ' the polyline itself, ends included.
@@ -429,12 +429,12 @@ Partial Public Class UCszelv
     Public Function polypont(ByVal polyhandle As String, ByVal basePt As Point3d)
         ' AutoCAD drawing database
 
-        Dim acDoc As Database
+        Dim acCurDb As Database
 
-        acDoc = HostApplicationServices.WorkingDatabase()
+        acCurDb = HostApplicationServices.WorkingDatabase()
 
 
-        Dim acTrans As Transaction = acDoc.TransactionManager.StartTransaction()
+        Dim acTrans As Transaction = acCurDb.TransactionManager.StartTransaction()
 
         Dim lngGripID As Long
         Dim ObjId As ObjectId
@@ -451,7 +451,7 @@ Partial Public Class UCszelv
         Dim Firstderivative As Vector3d
 
         Try
-            ObjId = acDoc.GetObjectId(False, handle, 0)
+            ObjId = acCurDb.GetObjectId(False, handle, 0)
             Dim acLWPoly As Polyline = acTrans.GetObject(ObjId, OpenMode.ForRead)
             Point11 = acLWPoly.GetClosestPointTo(basePt, False)
             pontok(0) = Point11
@@ -471,12 +471,12 @@ Partial Public Class UCszelv
     Public Function polybeoszt(ByVal polyhandle As String, ByVal Hosszszelvszam As Double)
         ' AutoCAD drawing database
 
-        Dim acDoc As Database
+        Dim acCurDb As Database
 
-        acDoc = HostApplicationServices.WorkingDatabase()
+        acCurDb = HostApplicationServices.WorkingDatabase()
 
 
-        Dim acTrans As Transaction = acDoc.TransactionManager.StartTransaction()
+        Dim acTrans As Transaction = acCurDb.TransactionManager.StartTransaction()
 
         Dim lngGripID As Long
         Dim ObjId As ObjectId
@@ -492,7 +492,7 @@ Partial Public Class UCszelv
 
 
         Try
-            ObjId = acDoc.GetObjectId(False, handle, 0)
+            ObjId = acCurDb.GetObjectId(False, handle, 0)
             Dim acLWPoly As Polyline = acTrans.GetObject(ObjId, OpenMode.ForRead)
             ' The distance must lie between 0 and the polyline length, or the call throws and only
             ' Nothing is returned.
@@ -512,12 +512,12 @@ Partial Public Class UCszelv
     Public Function polytorest(ByVal polyhandle As String, ByVal torespont As Point3d)
         ' AutoCAD drawing database
 
-        Dim acDoc As Database
+        Dim acCurDb As Database
 
-        acDoc = HostApplicationServices.WorkingDatabase()
+        acCurDb = HostApplicationServices.WorkingDatabase()
 
 
-        Dim acTrans As Transaction = acDoc.TransactionManager.StartTransaction()
+        Dim acTrans As Transaction = acCurDb.TransactionManager.StartTransaction()
 
         Dim lngGripID As Long
         Dim ObjId As ObjectId
@@ -533,7 +533,7 @@ Partial Public Class UCszelv
         Dim Derivativepoint As Point3d
 
         Try
-            ObjId = acDoc.GetObjectId(False, handle, 0)
+            ObjId = acCurDb.GetObjectId(False, handle, 0)
             Dim acLWPoly As Polyline = acTrans.GetObject(ObjId, OpenMode.ForRead)
             ' torespont must already lie on the polyline. The distance, point and parameter round
             ' trip gives the parameter needed for the derivative.
@@ -556,12 +556,12 @@ Partial Public Class UCszelv
     End Function
     Public Function polypont2(ByVal polyhandle As String, ByVal KIVpont As Point3d)
 
-        Dim acDoc As Database
+        Dim acCurDb As Database
 
-        acDoc = HostApplicationServices.WorkingDatabase()
+        acCurDb = HostApplicationServices.WorkingDatabase()
 
 
-        Dim acTrans As Transaction = acDoc.TransactionManager.StartTransaction()
+        Dim acTrans As Transaction = acCurDb.TransactionManager.StartTransaction()
 
         Dim lngGripID As Long
         Dim ObjId As ObjectId
@@ -578,7 +578,7 @@ Partial Public Class UCszelv
         Dim kozelpont As Point3d
 
         Try
-            ObjId = acDoc.GetObjectId(False, handle, 0)
+            ObjId = acCurDb.GetObjectId(False, handle, 0)
             Dim acLWPoly As Polyline = acTrans.GetObject(ObjId, OpenMode.ForRead)
             ' Projects the picked point onto the polyline first, so any pick point is accepted,
             ' unlike polytorest.
