@@ -9,14 +9,13 @@ Partial Public Class UCszelv
         Dim acDoc As AcadDocument = AcadThisDrawing()
         Dim objSelSetC As AcadSelectionSet
 
-        Dim ANYPoint As AcadLine, ANYPoint2 As AcadLine, ACADPLine As AcadLWPolyline, ACADBLOCK As AcadBlockReference
+        Dim ANYLine As AcadLine, ANYLine2 As AcadLine, ACADPLine As AcadLWPolyline, ACADBLOCK As AcadBlockReference
 
-        Dim ac002 As Integer, p1(0 To 2) As Double, p1z(0 To 2) As Double, sA1, tpoint As Double, basePoint(0 To 2) As Double
+        Dim i As Integer, p1(0 To 2) As Double, p1z(0 To 2) As Double, sA1, tpoint As Double, basePoint(0 To 2) As Double
         Dim klpont(0 To 2) As Double, forgpont(0 To 2) As Double
-        Dim c5, c6, stvpont, endvpont, A3Dpoints As Object, valid_point As Double, forgszog As Double, valaszfeli As String
+        Dim c5, c6, stvpont, endvpont, A3Dpoints As Object, offset_distance As Double, forgszog As Double, valaszfeli As String
         Dim dblLineWidth As Double
         Dim strLayer As String
-        Dim i As Integer
 
         Dim ColorIndex As Integer
         Dim localPlace As Integer, localScale As Integer, Placeintext As String
@@ -27,7 +26,7 @@ Partial Public Class UCszelv
         Dim pspace As Integer, angle As Double, rVal2
         Dim atributes As Object, attri1 As AcadAttributeReference
         Dim pont1, pont2, i1
-        Dim polyline0 As Double, pont0(0 To 4)
+        Dim hosszpont As Double, pont0(0 To 4)
         Dim p2fok(0 To 2) As Double
         Dim kp2(0 To 2) As Double
         Dim kt1(0 To 2) As Double
@@ -37,7 +36,7 @@ Partial Public Class UCszelv
         Dim klpont2(0 To 2) As Double
         Dim vonalszog As Double
         Dim keditpont(2, 0) As Double
-        Dim Pontok As AcadObject
+        Dim Objektum As AcadObject
         Dim Point0 As AcadPoint
         Dim Block0 As AcadBlockReference
         Dim Line0 As AcadLine
@@ -47,9 +46,9 @@ Partial Public Class UCszelv
         Dim koord3d As Object, maxj2 As Integer, maxj0 As Integer
 
         Dim Point2 As Point3d, vector2 As Vector3d, enttype0 As String, globarbmaske As String
-        Dim nextstationT As Double, nextstation As Double
+        Dim nextstationT As Double, kiirasokkoza As Double
         Dim VectorPSPincelevel(0 To 2) As Double
-        Double.TryParse(TextBox4.Text, nextstation)
+        Double.TryParse(TextBox4.Text, kiirasokkoza)
         Double.TryParse(TextBox1.Text, nextstationT)
         Dim AttributeString As String, valid As String
         Dim atrib3 As String, eleres As String
@@ -78,19 +77,19 @@ Partial Public Class UCszelv
 
                     ' An empty, unreadable or zero step in TextBox4 becomes 0.1 and sets eleres to
                     ' "IGEN". That later deletes every offset line, so only the labels remain.
-                    If nextstation = 0 Then
-                        nextstation = 0.1
+                    If kiirasokkoza = 0 Then
+                        kiirasokkoza = 0.1
                         eleres = "IGEN"
                     End If
                     objSelSetC = ssselectSCRALL("K0011X", "Select objects (point, block, circle, arc, line, polyline, 3D polyline) along the polyline: [ESC] :")
                     ' feliratrakas pontkerészítés
 
-                    For Each Pontok In objSelSetC
+                    For Each Objektum In objSelSetC
                         ' Entity types not handled below keep "NEM" and are skipped.
                         enttype0 = "NEM"
                         globarbmaske = ""
-                        If Pontok.ObjectName.ToString = "AcDbPoint" Then
-                            Point0 = Pontok
+                        If Objektum.ObjectName.ToString = "AcDbPoint" Then
+                            Point0 = Objektum
                             ' Each entity resets keditpont, so vertices from the previous object
                             ' never carry over.
                             ReDim keditpont(2, 0)
@@ -100,8 +99,8 @@ Partial Public Class UCszelv
                             enttype0 = "IGEN"
                             globarbmaske = "POINT"
                         End If
-                        If Pontok.ObjectName.ToString = "AcDbLine" Then
-                            Line0 = Pontok
+                        If Objektum.ObjectName.ToString = "AcDbLine" Then
+                            Line0 = Objektum
                             ReDim keditpont(2, 1)
                             klpont2 = Line0.StartPoint
                             keditpont(0, 0) = klpont2(0)
@@ -112,20 +111,20 @@ Partial Public Class UCszelv
                             enttype0 = "IGEN"
                             globarbmaske = "LINE"
                         End If
-                        If Pontok.ObjectName.ToString = "AcDbPolyline" Then
-                            Polyline0a = Pontok
+                        If Objektum.ObjectName.ToString = "AcDbPolyline" Then
+                            Polyline0a = Objektum
                             A3Dpoints = Polyline0a.Coordinates
                             ReDim keditpont(2, 0)
                             maxj0 = 0
 
                             ' Lightweight polyline coordinates are flat X,Y pairs, so the loop
                             ' steps by 2.
-                            For ac002 = 0 To A3Dpoints.length - 1 Step 2
+                            For i = 0 To A3Dpoints.length - 1 Step 2
                                 ' ReDim Preserve can only grow the last dimension. That is why
                                 ' vertices are stored as columns and the X/Y/Z rows come first.
                                 ReDim Preserve keditpont(2, maxj0)
-                                keditpont(0, maxj0) = A3Dpoints(ac002)
-                                keditpont(1, maxj0) = A3Dpoints(ac002 + 1)
+                                keditpont(0, maxj0) = A3Dpoints(i)
+                                keditpont(1, maxj0) = A3Dpoints(i + 1)
                                 maxj0 = maxj0 + 1
                             Next
                             globarbmaske = "POLYLINE"
@@ -136,25 +135,25 @@ Partial Public Class UCszelv
                                 enttype0 = "NEM"
                             End If
                         End If
-                        If Pontok.ObjectName.ToString = "AcDb3dPolyline" Then
-                            polyline3d = Pontok
+                        If Objektum.ObjectName.ToString = "AcDb3dPolyline" Then
+                            polyline3d = Objektum
                             A3Dpoints = polyline3d.Coordinates
                             ReDim keditpont(2, 0)
                             maxj0 = 0
 
                             ' 3D polyline coordinates are flat X,Y,Z triples. The loop steps by 3
                             ' and keeps only X and Y, so heights are ignored.
-                            For ac002 = 0 To A3Dpoints.length - 2 Step 3
+                            For i = 0 To A3Dpoints.length - 2 Step 3
                                 ReDim Preserve keditpont(2, maxj0)
-                                keditpont(0, maxj0) = A3Dpoints(ac002)
-                                keditpont(1, maxj0) = A3Dpoints(ac002 + 1)
+                                keditpont(0, maxj0) = A3Dpoints(i)
+                                keditpont(1, maxj0) = A3Dpoints(i + 1)
                                 maxj0 = maxj0 + 1
                             Next
                             enttype0 = "IGEN"
                             globarbmaske = "3D POLYLINE"
                         End If
-                        If Pontok.ObjectName.ToString = "AcDbBlockReference" Then
-                            Block0 = Pontok
+                        If Objektum.ObjectName.ToString = "AcDbBlockReference" Then
+                            Block0 = Objektum
                             ReDim keditpont(2, 0)
                             klpont2 = Block0.InsertionPoint
                             keditpont(0, 0) = klpont2(0)
@@ -163,8 +162,8 @@ Partial Public Class UCszelv
                             atrib3 = ""
                             If Block0.HasAttributes Then
                                 atributes = Block0.GetAttributes
-                                For ac002 = 0 To atributes.length - 1
-                                    attri1 = atributes(ac002)
+                                For i = 0 To atributes.length - 1
+                                    attri1 = atributes(i)
                                     atrib3 = atrib3 & ";" & attri1.TextString
                                 Next
                                 ' The label text is "BLOCK;" plus the block name, followed by each
@@ -174,8 +173,8 @@ Partial Public Class UCszelv
                                 globarbmaske = "BLOCK;" & Block0.EffectiveName
                             End If
                         End If
-                        If Pontok.ObjectName.ToString = "AcDbCircle" Then
-                            CircleA = Pontok
+                        If Objektum.ObjectName.ToString = "AcDbCircle" Then
+                            CircleA = Objektum
                             ReDim keditpont(2, 0)
                             klpont2 = CircleA.Center
                             keditpont(0, 0) = klpont2(0)
@@ -183,8 +182,8 @@ Partial Public Class UCszelv
                             enttype0 = "IGEN"
                             globarbmaske = "CIRCLE"
                         End If
-                        If Pontok.ObjectName.ToString = "AcDbArc" Then
-                            ArcA = Pontok
+                        If Objektum.ObjectName.ToString = "AcDbArc" Then
+                            ArcA = Objektum
                             ReDim keditpont(2, 1)
                             klpont2 = ArcA.StartPoint
                             keditpont(0, 0) = klpont2(0)
@@ -201,18 +200,18 @@ Partial Public Class UCszelv
                             ' The vertex count is the total element count divided by the row
                             ' count. For example, keditpont(2, 3) holds 12 elements, 12 / 3 gives
                             ' 4, so the loop runs for columns 0 to 3.
-                            For ac002 = 0 To (keditpont.Length / (UBound(keditpont, 1) + 1)) - 1
-                                p1(0) = keditpont(0, ac002)
-                                p1(1) = keditpont(1, ac002)
+                            For i = 0 To (keditpont.Length / (UBound(keditpont, 1) + 1)) - 1
+                                p1(0) = keditpont(0, i)
+                                p1(1) = keditpont(1, i)
 
                                 ' The object point is projected with Z = 0. All stationing is done
                                 ' in the XY plane.
                                 pont0 = polypont2(ACADPLine.Handle, New Point3d(p1(0), p1(1), 0)) 'Ez nagyon fontos function, polypont2-be különösen ügyelni kell a pont értékére!!!
 
-                                polyline0 = pont0(2)
+                                hosszpont = pont0(2)
                                 ' Only projections strictly inside the polyline are labelled. A
                                 ' foot exactly at the start (0) or at the full length is skipped.
-                                If polyline0 < ACADPLine.Length And polyline0 > 0 Then
+                                If hosszpont < ACADPLine.Length And hosszpont > 0 Then
                                     Point2 = pont0(0)
                                     klpont(0) = Point2.X ' X CONVERT
                                     klpont(1) = Point2.Y ' Y CONVERT
@@ -221,43 +220,43 @@ Partial Public Class UCszelv
                                     kt1(0) = vector2.X + Point2.X
                                     kt1(1) = vector2.Y + Point2.Y
 
-                                    valid_point = tavketpont(p1, klpont)
+                                    offset_distance = tavketpont(p1, klpont)
                                     'RAKJUK ÁT XY_BAN
 
-                                    kt2 = pontvisszafromszogtavolsag(klpont(0), klpont(1), valid_point, vonalszogfromtwopoints(klpont, kt1))
-                                    ANYPoint = acDoc.ModelSpace.AddLine(klpont, kt2)
-                                    ANYPoint2 = acDoc.ModelSpace.AddLine(klpont, kt2)
+                                    kt2 = pontvisszafromszogtavolsag(klpont(0), klpont(1), offset_distance, vonalszogfromtwopoints(klpont, kt1))
+                                    ANYLine = acDoc.ModelSpace.AddLine(klpont, kt2)
+                                    ANYLine2 = acDoc.ModelSpace.AddLine(klpont, kt2)
                                     ' Only this line is tagged with the polyline handle. The erase
                                     ' and report buttons find station lines through this tag, so
                                     ' an untagged line is invisible to them.
-                                    ObjSetXData(ANYPoint, "TelmetorStation", ACADPLine.Handle)
-                                    forgszog = ANYPoint.Angle
+                                    ObjSetXData(ANYLine, "TelmetorStation", ACADPLine.Handle)
+                                    forgszog = ANYLine.Angle
 
-                                    ANYPoint.EndPoint = p1
+                                    ANYLine.EndPoint = p1
 
-                                    ANYPoint2.Rotate(klpont, (Math.PI / 2))
+                                    ANYLine2.Rotate(klpont, (Math.PI / 2))
                                     ' Rotating the tangent copy by +90° about the foot gives the
                                     ' left-hand normal. If the offset line's angle is within
                                     ' 90° of it either way round 0 (the cosine of the
                                     ' difference is positive), the object counts as LEFT,
                                     ' otherwise RIGHT.
-                                    If Math.Cos(ANYPoint.Angle - ANYPoint2.Angle) > 0 Then
-                                        forgszog = ANYPoint.Angle - (Math.PI / 2)
+                                    If Math.Cos(ANYLine.Angle - ANYLine2.Angle) > 0 Then
+                                        forgszog = ANYLine.Angle - (Math.PI / 2)
                                         ' The station is the distance along the polyline, minus
                                         ' globkhossz, plus the start station from TextBox1. For
                                         ' example, 125.4 - 100 + 500 gives 525.4.
-                                        feliratlerakasaPONTRA(ANYPoint, forgszog, (polyline0 - globkhossz + nextstationT), polyline0, "LEFT", ACADPLine.Handle, globarbmaske)
+                                        feliratlerakasaPONTRA(ANYLine, forgszog, (hosszpont - globkhossz + nextstationT), hosszpont, "LEFT", ACADPLine.Handle, globarbmaske)
                                     Else
-                                        forgszog = ANYPoint.Angle + (Math.PI / 2)
-                                        feliratlerakasaPONTRA(ANYPoint, forgszog, (polyline0 - globkhossz + nextstationT), polyline0, "RIGHT", ACADPLine.Handle, globarbmaske)
+                                        forgszog = ANYLine.Angle + (Math.PI / 2)
+                                        feliratlerakasaPONTRA(ANYLine, forgszog, (hosszpont - globkhossz + nextstationT), hosszpont, "RIGHT", ACADPLine.Handle, globarbmaske)
                                     End If
                                     ' The rotated copy was only needed for the side test and is
                                     ' never tagged.
-                                    ANYPoint2.Delete()
+                                    ANYLine2.Delete()
                                     ' Index 2 of ComboBox3 also keeps the labels but removes the
                                     ' offset lines.
                                     If eleres = "IGEN" Or ComboBox3.SelectedIndex = 2 Then
-                                        ANYPoint.Delete()
+                                        ANYLine.Delete()
                                     End If
                                 End If
                             Next
