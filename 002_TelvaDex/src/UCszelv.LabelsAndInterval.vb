@@ -51,7 +51,7 @@ Partial Public Class UCszelv
         Dim kivalasztottBlock As AcadBlockReference
 
         Dim pontKezd(2), pontVeg(2)
-        Dim vision_Res As Object
+        Dim pontKoord As Object
 
         Dim arr(4) As Object
         Dim pont2, pont0 As Autodesk.AutoCAD.Geometry.Point3d
@@ -84,11 +84,11 @@ Partial Public Class UCszelv
         If kivalsztottponit Is Nothing Then Exit Sub
 
 
-        vision_Res = kivalsztottponit.Coordinates
-        kezdoPont(0) = vision_Res(0)
-        kezdoPont(1) = vision_Res(1)
+        pontKoord = kivalsztottponit.Coordinates
+        kezdoPont(0) = pontKoord(0)
+        kezdoPont(1) = pontKoord(1)
 
-        pont0 = New Autodesk.AutoCAD.Geometry.Point3d(vision_Res(0), vision_Res(1), 0)
+        pont0 = New Autodesk.AutoCAD.Geometry.Point3d(pontKoord(0), pontKoord(1), 0)
         arr = Per2Poly(valasztottpolyline.Handle, pont0)
         pont2 = arr(0)
         vegPont(0) = pont2.X
@@ -352,7 +352,7 @@ Partial Public Class UCszelv
         Dim attribu As Object
         Dim kivalasztottBlock As AcadBlockReference
         Dim pontKezd(2), pontVeg(2)
-        Dim vision_Res As Object
+        Dim pontKoord As Object
         Dim arr(4) As Object
         Dim kiirVektor As Autodesk.AutoCAD.Geometry.Vector3d
         Dim vonalLine As AcadLine
@@ -374,7 +374,7 @@ Partial Public Class UCszelv
         Dim masikVonalDist, vonalSzelvSort As Double
 
 
-        Dim masik_vonal_kis_eltolas, EsettegesAzUresrefaluvan1, EsettegesAzUresrefaluvan2 As Double
+        Dim masik_vonal_kis_eltolas As Double
         Dim kisdiffnem As Double
         Dim pontSzelv, pontAdott, pontkozepe(2), pont1(2), pont2(2), bal_jobb As String
         Dim pont0(2), pontct1(2), pontct2(2), pontct3(2) As Double
@@ -659,8 +659,8 @@ Partial Public Class UCszelv
                 ObjSetXData(vonalLine, "TelmetorStation", tav.Handle)
 
 
-                Dim k_forgszog_ujra_sehol_se_latta As Double
-                k_forgszog_ujra_sehol_se_latta = vonalLine.Angle
+                Dim k_forgszog_kezdo As Double
+                k_forgszog_kezdo = vonalLine.Angle
 
                 If ComboBox3.SelectedIndex = 1 Then
                     vegVonalLine = acaddoc.ModelSpace.AddLine(pDirekt3, kiszamol2)
@@ -672,13 +672,13 @@ Partial Public Class UCszelv
                     If ComboBox3.SelectedIndex = 1 Then
                         vegVonalLine.Rotate(pDirekt3, -PI / 2)
                     End If
-                    Call feliratlerakasa(vonalLine, k_forgszog_ujra_sehol_se_latta, kivalaztottTavolsag - globkhossz, 0, "LEFT", tav.Handle)
+                    Call feliratlerakasa(vonalLine, k_forgszog_kezdo, kivalaztottTavolsag - globkhossz, 0, "LEFT", tav.Handle)
                 Else
                     vonalLine.Rotate(pDirekt3, -PI / 2)
                     If ComboBox3.SelectedIndex = 1 Then
                         vegVonalLine.Rotate(pDirekt3, PI / 2)
                     End If
-                    Call feliratlerakasa(vonalLine, k_forgszog_ujra_sehol_se_latta, kivalaztottTavolsag - globkhossz, 0, "RIGHT", tav.Handle)
+                    Call feliratlerakasa(vonalLine, k_forgszog_kezdo, kivalaztottTavolsag - globkhossz, 0, "RIGHT", tav.Handle)
                 End If
 
                 If mastersorolt = "IGEN" Or ComboBox3.SelectedIndex = 2 Then
