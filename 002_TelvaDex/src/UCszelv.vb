@@ -111,8 +111,8 @@ Partial Public Class UCszelv
         'AcadObject típusú változók
         'helyi változók
         Dim myObject As AcadObject
-        Dim kutyu As String
-        Dim kutsplit As Object
+        Dim xdataszoveg As String
+        Dim xdatamezok As Object
 
         Dim DWGFile As AcadDocument = AcadThisDrawing()
         intCode(0) = 1001
@@ -134,11 +134,11 @@ Partial Public Class UCszelv
 
                 myObject.GetXData(XDataType, valxdataType, valxdataValue)
                 'xdata szöveges lekérdezése
-                kutyu = valxdataValue(1)
+                xdataszoveg = valxdataValue(1)
                 ' The first ';'-separated field is the tag compared with torlendo.
-                kutsplit = kutyu.Split(";")
+                xdatamezok = xdataszoveg.Split(";")
 
-                If kutsplit(0) = torlendo Then
+                If xdatamezok(0) = torlendo Then
 
                     myObject.Delete()
                 Else
@@ -206,8 +206,8 @@ Partial Public Class UCszelv
         'AcadObject típusú változók
         'helyi változók
         Dim myObject As AcadObject
-        Dim kutyu As String
-        Dim kutsplit As Object
+        Dim xdataszoveg As String
+        Dim xdatamezok As Object
 
         Dim TelmetorStation(50, 0) As String
         Dim MAXMEZO As Integer
@@ -233,21 +233,21 @@ Partial Public Class UCszelv
 
             myObject.GetXData(XDataType, valxdataType, valxdataValue)
             'xdata szöveges lekérdezése
-            kutyu = valxdataValue(1)
-            kutsplit = kutyu.Split(";")
+            xdataszoveg = valxdataValue(1)
+            xdatamezok = xdataszoveg.Split(";")
 
-            If kutsplit(0) = torlendo Then
+            If xdatamezok(0) = torlendo Then
 
-                If kutsplit.length > 1 Then
+                If xdatamezok.length > 1 Then
 
 
                     ' The array is laid out as (field, record) because ReDim Preserve can only
                     ' grow the last dimension; fields past index 50 are dropped.
                     ReDim Preserve TelmetorStation(50, j)
 
-                    For k = 0 To kutsplit.length - 1
+                    For k = 0 To xdatamezok.length - 1
                         If k < 51 Then
-                            TelmetorStation(k, j) = kutsplit(k)
+                            TelmetorStation(k, j) = xdatamezok(k)
                         End If
                     Next
                     j = j + 1
@@ -255,8 +255,8 @@ Partial Public Class UCszelv
 
                 ' MAXMEZO counts every record with the matching tag, including single-field ones
                 ' that are not stored.
-                If kutsplit.length > MAXMEZO Then
-                    MAXMEZO = kutsplit.length
+                If xdatamezok.length > MAXMEZO Then
+                    MAXMEZO = xdatamezok.length
                 End If
 
             Else
