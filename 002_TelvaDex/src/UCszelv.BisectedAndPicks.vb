@@ -32,7 +32,7 @@ Partial Public Class UCszelv
         Dim n As Integer
         Dim p As Integer
         Dim ii As Integer
-        Dim ipline As String
+        Dim segedvonal As String
         Dim jj As Integer
         Dim vonalszam As Integer
         Dim vonalszam0 As Double
@@ -72,12 +72,12 @@ Partial Public Class UCszelv
                 ' added before a failure stay in the drawing.
                 pline = oDoc.HandleToObject(Label12.Text)
 
-                ipline = "NEM"
+                segedvonal = "NEM"
                 ' A zero tick length still needs a line to orient the label, so 0.1 is used and
                 ' the "IGEN" flag deletes that line afterwards.
                 If kiirasokkoza = 0 Then
                     kiirasokkoza = 0.1
-                    ipline = "IGEN"
+                    segedvonal = "IGEN"
                 End If
 
                 ocs = pline.Coordinates
@@ -212,7 +212,7 @@ Partial Public Class UCszelv
 
                         ' Deletion must come after feliratlerakasa, which uses the line. With the
                         ' "IGEN" flag or ComboBox3 index 2, only the label remains.
-                        If ipline = "IGEN" Or Me.ComboBox3.SelectedIndex = 2 Then
+                        If segedvonal = "IGEN" Or Me.ComboBox3.SelectedIndex = 2 Then
                             Vonalszelveny.Delete()
                             If Me.ComboBox3.SelectedIndex = 1 Then Vonalszelveny2.Delete()
                         End If
@@ -266,7 +266,7 @@ Partial Public Class UCszelv
                         feliratlerakasa(Vonalszelveny, vonalszog, extend, globkhossz, "RIGHT", pline.Handle)
                     End If
 
-                    If ipline = "IGEN" Or Me.ComboBox3.SelectedIndex = 2 Then
+                    If segedvonal = "IGEN" Or Me.ComboBox3.SelectedIndex = 2 Then
                         Vonalszelveny.Delete()
                         If Me.ComboBox3.SelectedIndex = 1 Then Vonalszelveny2.Delete()
                     End If
@@ -324,7 +324,7 @@ Partial Public Class UCszelv
 
                     feliratlerakasa(Vonalszelveny, vonalszog - Math.PI / 2, pline.Length - globkhossz + extend, pline.Length, "RIGHT", pline.Handle)
                 End If
-                If ipline = "IGEN" Or Me.ComboBox3.SelectedIndex = 2 Then
+                If segedvonal = "IGEN" Or Me.ComboBox3.SelectedIndex = 2 Then
                     Vonalszelveny.Delete()
                     If Me.ComboBox3.SelectedIndex = 1 Then Vonalszelveny2.Delete()
                 End If
@@ -368,7 +368,7 @@ Partial Public Class UCszelv
         Dim n As Integer
         Dim p As Integer
         Dim ii As Integer
-        Dim ipline As String
+        Dim segedvonal As String
         Dim jj As Integer
         Dim vonalszam As Integer
         Dim vonalszam0 As Double
@@ -412,10 +412,10 @@ Partial Public Class UCszelv
             ' after ESC.
             While Label12.Text <> ""
                 Try
-                    ipline = "NEM"
+                    segedvonal = "NEM"
                     If kiirasokkoza = 0 Then
                         kiirasokkoza = 0.1
-                        ipline = "IGEN"
+                        segedvonal = "IGEN"
                     End If
 
                     oDoc.Utility.Prompt("Specify point along the polyline: [ESC] :")
@@ -473,7 +473,7 @@ Partial Public Class UCszelv
                             feliratlerakasa(Vonalszelveny, vonalszog, distance - globkhossz + extend, distance, "RIGHT", pline.Handle)
 
                         End If
-                        If ipline = "IGEN" Or Me.ComboBox3.SelectedIndex = 2 Then
+                        If segedvonal = "IGEN" Or Me.ComboBox3.SelectedIndex = 2 Then
                             Vonalszelveny.Delete()
                             If Me.ComboBox3.SelectedIndex = 1 Then Vonalszelveny2.Delete()
                         End If
@@ -530,7 +530,7 @@ Partial Public Class UCszelv
         Dim n As Integer
         Dim p As Integer
         Dim ii As Integer
-        Dim ipline As String
+        Dim segedvonal As String
         Dim jj As Integer
         Dim vonalszam As Integer
         Dim vonalszam0 As Double
@@ -572,10 +572,10 @@ Partial Public Class UCszelv
 
             While Label12.Text <> ""
                 Try
-                    ipline = "NEM"
+                    segedvonal = "NEM"
                     If kiirasokkoza = 0 Then
                         kiirasokkoza = 0.1
-                        ipline = "IGEN"
+                        segedvonal = "IGEN"
                     End If
 
                     oDoc.Utility.Prompt("Specify point along the polyline: [ESC] :")
@@ -630,7 +630,7 @@ Partial Public Class UCszelv
 
                         Vonalszelveny2.Delete()
 
-                        If ipline = "IGEN" Or Me.ComboBox3.SelectedIndex = 2 Then
+                        If segedvonal = "IGEN" Or Me.ComboBox3.SelectedIndex = 2 Then
                             Vonalszelveny.Delete()
                         End If
 

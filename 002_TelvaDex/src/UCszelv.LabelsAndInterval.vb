@@ -403,7 +403,7 @@ Partial Public Class UCszelv
         Dim feliratIranygarat As Object
 
         Dim vegVonalLine As AcadLine
-        Dim mastersorolt As String
+        Dim segedvonal As String
 
         Dim forgszog, vonalangle2 As Double
         Dim harmadIras(1) As Double
@@ -435,13 +435,13 @@ Partial Public Class UCszelv
             Dim darab As Double
 
 
-            mastersorolt = "NEM"
+            segedvonal = "NEM"
 
             ' A zero tick length would give the label no direction or offset, so a 0.1 helper tick
             ' is drawn and deleted after labelling.
             If masikVonalDist = 0 Then
                 masikVonalDist = 0.1
-                mastersorolt = "IGEN"
+                segedvonal = "IGEN"
             End If
             ' An interval of 0 makes the quotient infinite and the Integer conversion throws,
             ' which lands in the Catch below and shows the polyline message.
@@ -517,7 +517,7 @@ Partial Public Class UCszelv
 
                     ' The tick was only needed to place the label. It is removed when the length
                     ' was zero or when ComboBox3 option 2 asks for labels without ticks.
-                    If mastersorolt = "IGEN" Or ComboBox3.SelectedIndex = 2 Then
+                    If segedvonal = "IGEN" Or ComboBox3.SelectedIndex = 2 Then
                         vonalLine.Delete()
                         If ComboBox3.SelectedIndex = 1 Then vegVonalLine.Delete()
                     End If
@@ -569,7 +569,7 @@ Partial Public Class UCszelv
                 feliratlerakasa(vonalLine, k_forgszog_ujra - PI / 2, tav.Length - globkhossz + kivalaztottTavolsag, tav.Length, "RIGHT", tav.Handle)
             End If
 
-            If mastersorolt = "IGEN" Or ComboBox3.SelectedIndex = 2 Then
+            If segedvonal = "IGEN" Or ComboBox3.SelectedIndex = 2 Then
                 vonalLine.Delete()
                 If ComboBox3.SelectedIndex = 1 Then vegVonalLine.Delete()
             End If
@@ -632,7 +632,7 @@ Partial Public Class UCszelv
                                 Call feliratlerakasa(vonalLine, k_forgszog_ketto, kivalaztottTavolsag - kisloop_inrange * vonalSzelvTav, darab, "RIGHT", tav.Handle)
                             End If
 
-                            If mastersorolt = "IGEN" Or ComboBox3.SelectedIndex = 2 Then
+                            If segedvonal = "IGEN" Or ComboBox3.SelectedIndex = 2 Then
                                 vonalLine.Delete()
                                 If ComboBox3.SelectedIndex = 1 Then vegVonalLine.Delete()
                             End If
@@ -681,7 +681,7 @@ Partial Public Class UCszelv
                     Call feliratlerakasa(vonalLine, k_forgszog_kezdo, kivalaztottTavolsag - globkhossz, 0, "RIGHT", tav.Handle)
                 End If
 
-                If mastersorolt = "IGEN" Or ComboBox3.SelectedIndex = 2 Then
+                If segedvonal = "IGEN" Or ComboBox3.SelectedIndex = 2 Then
                     vonalLine.Delete()
                     If ComboBox3.SelectedIndex = 1 Then vegVonalLine.Delete()
                 End If

@@ -45,13 +45,13 @@ Partial Public Class UCszelv
         Dim CircleA As AcadCircle, ArcA As AcadArc
         Dim koord3d As Object, maxj2 As Integer, maxj0 As Integer
 
-        Dim Point2 As Point3d, vector2 As Vector3d, enttype0 As String, globarbmaske As String
+        Dim Point2 As Point3d, vector2 As Vector3d, enttype0 As String, milyenObjektum As String
         Dim nextstationT As Double, kiirasokkoza As Double
         Dim VectorPSPincelevel(0 To 2) As Double
         Double.TryParse(TextBox4.Text, kiirasokkoza)
         Double.TryParse(TextBox1.Text, nextstationT)
         Dim AttributeString As String, valid As String
-        Dim atrib3 As String, eleres As String
+        Dim atrib3 As String, segedvonal As String
 
         Dim acblRefColl As Object
         Dim ii As Integer
@@ -73,13 +73,14 @@ Partial Public Class UCszelv
                 End Try
 
                 Try
-                    eleres = "NEM"
+                    segedvonal = "NEM"
 
-                    ' An empty, unreadable or zero step in TextBox4 becomes 0.1 and sets eleres to
-                    ' "IGEN". That later deletes every offset line, so only the labels remain.
+                    ' An empty, unreadable or zero tick length in TextBox4 becomes 0.1 and sets
+                    ' segedvonal to "IGEN". That later deletes every offset line, so only the labels
+                    ' remain.
                     If kiirasokkoza = 0 Then
                         kiirasokkoza = 0.1
-                        eleres = "IGEN"
+                        segedvonal = "IGEN"
                     End If
                     objSelSetC = ssselectSCRALL("K0011X", "Select objects (point, block, circle, arc, line, polyline, 3D polyline) along the polyline: [ESC] :")
                     ' feliratrakas pontkerészítés
@@ -87,7 +88,7 @@ Partial Public Class UCszelv
                     For Each Objektum In objSelSetC
                         ' Entity types not handled below keep "NEM" and are skipped.
                         enttype0 = "NEM"
-                        globarbmaske = ""
+                        milyenObjektum = ""
                         If Objektum.ObjectName.ToString = "AcDbPoint" Then
                             Point0 = Objektum
                             ' Each entity resets keditpont, so vertices from the previous object
@@ -97,7 +98,7 @@ Partial Public Class UCszelv
                             keditpont(0, 0) = klpont2(0)
                             keditpont(1, 0) = klpont2(1)
                             enttype0 = "IGEN"
-                            globarbmaske = "POINT"
+                            milyenObjektum = "POINT"
                         End If
                         If Objektum.ObjectName.ToString = "AcDbLine" Then
                             Line0 = Objektum
@@ -109,7 +110,7 @@ Partial Public Class UCszelv
                             keditpont(0, 1) = klpont2(0)
                             keditpont(1, 1) = klpont2(1)
                             enttype0 = "IGEN"
-                            globarbmaske = "LINE"
+                            milyenObjektum = "LINE"
                         End If
                         If Objektum.ObjectName.ToString = "AcDbPolyline" Then
                             Polyline0a = Objektum
@@ -127,7 +128,7 @@ Partial Public Class UCszelv
                                 keditpont(1, maxj0) = A3Dpoints(i + 1)
                                 maxj0 = maxj0 + 1
                             Next
-                            globarbmaske = "POLYLINE"
+                            milyenObjektum = "POLYLINE"
                             enttype0 = "IGEN"
                             ' The stationing polyline itself may be in the selection. Its own
                             ' vertices are not labelled.
@@ -150,7 +151,7 @@ Partial Public Class UCszelv
                                 maxj0 = maxj0 + 1
                             Next
                             enttype0 = "IGEN"
-                            globarbmaske = "3D POLYLINE"
+                            milyenObjektum = "3D POLYLINE"
                         End If
                         If Objektum.ObjectName.ToString = "AcDbBlockReference" Then
                             Block0 = Objektum
@@ -168,9 +169,9 @@ Partial Public Class UCszelv
                                 Next
                                 ' The label text is "BLOCK;" plus the block name, followed by each
                                 ' attribute value after a ';'. For example: "BLOCK;Name;A;B".
-                                globarbmaske = "BLOCK;" & Block0.EffectiveName & atrib3
+                                milyenObjektum = "BLOCK;" & Block0.EffectiveName & atrib3
                             Else
-                                globarbmaske = "BLOCK;" & Block0.EffectiveName
+                                milyenObjektum = "BLOCK;" & Block0.EffectiveName
                             End If
                         End If
                         If Objektum.ObjectName.ToString = "AcDbCircle" Then
@@ -180,7 +181,7 @@ Partial Public Class UCszelv
                             keditpont(0, 0) = klpont2(0)
                             keditpont(1, 0) = klpont2(1)
                             enttype0 = "IGEN"
-                            globarbmaske = "CIRCLE"
+                            milyenObjektum = "CIRCLE"
                         End If
                         If Objektum.ObjectName.ToString = "AcDbArc" Then
                             ArcA = Objektum
@@ -192,7 +193,7 @@ Partial Public Class UCszelv
                             keditpont(0, 1) = klpont2(0)
                             keditpont(1, 1) = klpont2(1)
                             enttype0 = "IGEN"
-                            globarbmaske = "ARC"
+                            milyenObjektum = "ARC"
                         End If
 
 
@@ -245,17 +246,17 @@ Partial Public Class UCszelv
                                         ' The station is the distance along the polyline, minus
                                         ' globkhossz, plus the start station from TextBox1. For
                                         ' example, 125.4 - 100 + 500 gives 525.4.
-                                        feliratlerakasaPONTRA(ANYLine, forgszog, (hosszpont - globkhossz + nextstationT), hosszpont, "LEFT", ACADPLine.Handle, globarbmaske)
+                                        feliratlerakasaPONTRA(ANYLine, forgszog, (hosszpont - globkhossz + nextstationT), hosszpont, "LEFT", ACADPLine.Handle, milyenObjektum)
                                     Else
                                         forgszog = ANYLine.Angle + (Math.PI / 2)
-                                        feliratlerakasaPONTRA(ANYLine, forgszog, (hosszpont - globkhossz + nextstationT), hosszpont, "RIGHT", ACADPLine.Handle, globarbmaske)
+                                        feliratlerakasaPONTRA(ANYLine, forgszog, (hosszpont - globkhossz + nextstationT), hosszpont, "RIGHT", ACADPLine.Handle, milyenObjektum)
                                     End If
                                     ' The rotated copy was only needed for the side test and is
                                     ' never tagged.
                                     ANYLine2.Delete()
                                     ' Index 2 of ComboBox3 also keeps the labels but removes the
                                     ' offset lines.
-                                    If eleres = "IGEN" Or ComboBox3.SelectedIndex = 2 Then
+                                    If segedvonal = "IGEN" Or ComboBox3.SelectedIndex = 2 Then
                                         ANYLine.Delete()
                                     End If
                                 End If

@@ -132,7 +132,7 @@ Partial Public Class UCszelv
         Dim segged2, seged3, seged4 As String
         Dim max, ossz As Integer
         Dim hanyszogletmegoszt, tavvegpont As Double
-        Dim atadlohossz As String
+        Dim segedvonal As String
         Dim obj As Object
         Dim Objattrhivkord3 As Autodesk.AutoCAD.Interop.Common.AcadAttributeReference
         Dim AcadPoint As Autodesk.AutoCAD.Interop.Common.AcadPoint
@@ -154,10 +154,10 @@ Partial Public Class UCszelv
         If Not (Label11.Text = "Not selected") Then
             Try
                 polyline1 = acadDoc.HandleToObject(Label12.Text)
-                atadlohossz = "NEM"
+                segedvonal = "NEM"
                 ' A zero length becomes 0.1 so a line still exists to carry the label angle.
                 ' "IGEN" marks that line for deletion once the label is placed.
-                If valasztotthosszszam = 0 Then valasztotthosszszam = 0.1 : atadlohossz = "IGEN"
+                If valasztotthosszszam = 0 Then valasztotthosszszam = 0.1 : segedvonal = "IGEN"
                 Dim coords As Object = polyline1.Coordinates
                 ' Coordinates is a flat list of X,Y pairs, so each step of 2 is one vertex.
                 For seg1 = 0 To coords.length - 1 Step 2
@@ -210,7 +210,7 @@ Partial Public Class UCszelv
                             End If
                             feliratlerakasa(Acadline1, szogj, tavvegpont - globkhossz + FelirattavnoveltB, tavvegpont, "RIGHT", polyline1.Handle)
                         End If
-                        If (atadlohossz = "IGEN") Or (ComboBox3.SelectedIndex = 2) Then
+                        If (segedvonal = "IGEN") Or (ComboBox3.SelectedIndex = 2) Then
                             Acadline1.Delete()
                             If ComboBox3.SelectedIndex = 1 Then Acadline2.Delete()
                         End If
@@ -255,7 +255,7 @@ Partial Public Class UCszelv
                         feliratlerakasa(Acadline1, szogj, FelirattavnoveltB, globkhossz, "RIGHT", polyline1.Handle)
                     End If
 
-                    If (atadlohossz = "IGEN") Or (ComboBox3.SelectedIndex = 2) Then
+                    If (segedvonal = "IGEN") Or (ComboBox3.SelectedIndex = 2) Then
                         Acadline1.Delete()
                         If ComboBox3.SelectedIndex = 1 Then Acadline2.Delete()
                     End If
@@ -301,7 +301,7 @@ Partial Public Class UCszelv
                     End If
                     feliratlerakasa(Acadline1, szogj - Math.PI / 2, polyline1.Length - globkhossz + FelirattavnoveltB, polyline1.Length, "RIGHT", polyline1.Handle)
                 End If
-                If (atadlohossz = "IGEN") Or (ComboBox3.SelectedIndex = 2) Then
+                If (segedvonal = "IGEN") Or (ComboBox3.SelectedIndex = 2) Then
                     Acadline1.Delete()
                     If ComboBox3.SelectedIndex = 1 Then Acadline2.Delete()
                 End If
