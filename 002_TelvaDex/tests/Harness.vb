@@ -7,7 +7,7 @@ Imports Autodesk.AutoCAD.Interop
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Module Harness
-    ' The drawing of the job figures: the polyline is handle 1, the point handle 2.
+    ' The drawing most tests run on: the polyline is handle 1, the point handle 2.
     Public ReadOnly Sample As String() = {"STYLE Standard", "LWPOLYLINE 0,0 100,0 100,50", "POINT 30,10"}
 
     Public Function OpenDrawing(ParamArray lines As String()) As AcadDocument
